@@ -1,5 +1,5 @@
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions.Data
 
 ''' <summary>
 ''' Lists subjects for setting up habilitations, either from a course's curriculum or from an

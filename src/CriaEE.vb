@@ -1,6 +1,6 @@
 Imports InovarServices
-Imports MilaLia.Core
-Imports MilaLia.Core.[Shared]
+Imports InovarMais.Core
+Imports InovarMais.Core.[Shared]
 Imports InovarRecorrenteDAL
 
 Public Class CriaEE

@@ -23,7 +23,7 @@ Public Class UtilizadorService
 
         Dim ligUser As New DALIDENT.LigacaoUtilizadorProfessor(DALIDENT.LigacaoUtilizadorProfessor.Columns.Fk_Professor, pkProfessor)
 
-        Dim u = InovarServices.InovarMembership.GetUser(ligUser.Fk_Utilizador)
+        Dim u = InovarMembership.GetUser(ligUser.Fk_Utilizador)
         If u Is Nothing Then
             Return False
         End If
@@ -36,7 +36,7 @@ Public Class UtilizadorService
 
         Dim lPks As New DALIDENT.LigacaoUtilizadorProfessorCollection
 
-        Dim DService As New InovarServices.EnsinoBasico.DocenteService
+        Dim DService As New Services.DocenteService
 
         Dim connStringUtilizadores = System.Configuration.ConfigurationManager.AppSettings("ConexaoUtilizadores")
 
@@ -54,7 +54,7 @@ Public Class UtilizadorService
 
                 Dim email As String = If(prof.Email <> "", prof.Email, "no.email@nowhere.com")
 
-                Dim mU = InovarServices.InovarMembership.CreateUser(NumID, NumID, email)
+                Dim mU = InovarMembership.CreateUser(NumID, NumID, email)
 
                 Dim ligUser As New DALIDENT.LigacaoUtilizadorProfessor
 
@@ -76,9 +76,9 @@ Public Class UtilizadorService
     End Sub
 
     Private Sub SetNameUser(login As String, pass As String, name As String, email As String)
-        Dim u = InovarServices.InovarMembership.GetUser(login)
+        Dim u = InovarMembership.GetUser(login)
         If u Is Nothing OrElse CInt(u.ProviderUserKey) = 0 Then
-            u = InovarServices.InovarMembership.CreateUser(login, pass, If(email <> "", email, "no.email@nowhere.com"))
+            u = InovarMembership.CreateUser(login, pass, If(email <> "", email, "no.email@nowhere.com"))
         End If
         SetNameUser(u.ProviderUserKey, name)
     End Sub

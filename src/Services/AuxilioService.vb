@@ -1,7 +1,7 @@
-Imports MilaLia.Core
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Collections
-Imports QuabeTro
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL
 Imports RecorrenteService.DALDTOs
 Imports SubSonic
 

@@ -1,11 +1,11 @@
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioRecorrenteDAL.DALIDENT
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DALIDENT
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports ServiceStack.Text
 Imports SubSonic
-Imports GalmelioRecorrenteDAL
+Imports InovarRecorrenteDAL
 
 Namespace Services
 Public Class AvaliacaoServiceNew

@@ -1,13 +1,13 @@
 Imports System.Data
 Imports SubSonic
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports System.Web
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DAL
 Imports RecorrenteService.DALDTOs
-Imports DAL = GalmelioRecorrenteDAL.DAL
-Imports DALIDENT = GalmelioRecorrenteDAL.DALIDENT
+Imports DAL = InovarRecorrenteDAL.DAL
+Imports DALIDENT = InovarRecorrenteDAL.DALIDENT
 
 
 Namespace Services
@@ -24,7 +24,7 @@ Namespace Services
             ' The joins drop lessons whose shift has no teacher. A shift with several teachers
             ' yields one row per teacher. The room join is outer, so a lesson without a room keeps
             ' an empty abbreviation.
-            tabela = GalmelioMais.Core.SQL.Q(connString, DAL.DB.Select(" distinct " & HorarioData.Columns.Pk_HorarioDatas, HorarioData.Columns.Data, HorarioData.Columns.TempoLectivo, _
+            tabela = InovarMais.Core.SQL.Q(connString, DAL.DB.Select(" distinct " & HorarioData.Columns.Pk_HorarioDatas, HorarioData.Columns.Data, HorarioData.Columns.TempoLectivo, _
                                               HorarioData.Columns.Fk_OfertaTurno, HorarioData.Columns.Fk_OfertaCurricular, OfertaTurno.Columns.Numero, Sala.Columns.Abreviatura, _
                                               HorarioData.Columns.Fk_Sala, Disciplina.Columns.Pk_Disciplina, Disciplina.Columns.NomeExtenso, _
                                               ProfessorTurno.Columns.Fk_Professor) _

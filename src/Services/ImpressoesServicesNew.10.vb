@@ -1,10 +1,10 @@
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Collections
 
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions
 Imports SubSonic
 Imports RecorrenteService.DALDTOs
 Imports RecorrenteService.Services

@@ -1,5 +1,5 @@
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Enumerados.Documentos.TipoOrigem
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Enumerados.Documentos.TipoOrigem
 Imports ServiceStack.Text
 
 Namespace Services
@@ -157,9 +157,9 @@ Partial Public Class ImpressoesServicesNew
 
         ' A student can have several enrolments in the class, so enrolment and subject ids are
         ' reduced to distinct values before the IN lookups.
-        Dim idMatriculas = GalmelioMais.Core.Extensions.Data.DataTables.Distinct(disciplinas, GalmelioRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula)
+        Dim idMatriculas = InovarMais.Core.Extensions.Data.DataTables.Distinct(disciplinas, GalmelioRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula)
 
-        Dim IDsdisciplinas = GalmelioMais.Core.Extensions.Data.DataTables.Distinct(disciplinas, GalmelioRecorrenteDAL.DAL.MatrizCurricular.Columns.Fk_Disciplina)
+        Dim IDsdisciplinas = InovarMais.Core.Extensions.Data.DataTables.Distinct(disciplinas, GalmelioRecorrenteDAL.DAL.MatrizCurricular.Columns.Fk_Disciplina)
 
         nomeDisciplinas = GalmelioRecorrenteDAL.DAL.DB.Select().From(GalmelioRecorrenteDAL.DAL.Disciplina.Schema).Where(GalmelioRecorrenteDAL.DAL.Disciplina.Columns.Pk_Disciplina).In(IDsdisciplinas).ExecuteAsCollection(Of GalmelioRecorrenteDAL.DAL.DisciplinaCollection)().GetList
 
@@ -192,7 +192,7 @@ Partial Public Class ImpressoesServicesNew
         Dim HabilitacoesRecorrenteDisciplina As List(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina)
         HabilitacoesRecorrenteDisciplina = (New GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinaCollection).Where(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina.Columns.Fk_HabilitacoesRecorrente, habilitacaoRecorrente.Pk_HabilitacoesRecorrente).Load.GetList
         ' Modules for all of the student's grade disciplines, loaded in one query.
-        Dim habilitacoesRecorrenteModulos As List(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo) = GalmelioRecorrenteDAL.DAL.DB.Select().From(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo.Schema).Where(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).In(GalmelioMais.Core.Extensions.Collections.Lists.Distinct(HabilitacoesRecorrenteDisciplina, GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina.Columns.Pk_HabilitacoesRecorrenteDisciplinas)).ExecuteAsCollection(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModuloCollection)().GetList
+        Dim habilitacoesRecorrenteModulos As List(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo) = GalmelioRecorrenteDAL.DAL.DB.Select().From(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo.Schema).Where(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).In(InovarMais.Core.Extensions.Collections.Lists.Distinct(HabilitacoesRecorrenteDisciplina, GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina.Columns.Pk_HabilitacoesRecorrenteDisciplinas)).ExecuteAsCollection(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModuloCollection)().GetList
         For Each dataRowDisciplina As DataRow In disciplinas.Rows
 
             Dim habilitacaoRecorrenteDisciplinaModulos As List(Of GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplinasModulo)

@@ -1,8 +1,8 @@
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports RecorrenteService.DALDTOs
 
 

@@ -1,10 +1,10 @@
 Imports InovarRecorrenteDAL
 Imports InovarRecorrenteDAL.DAL
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Collections
-Imports MilaLia.Core.Linq
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Linq
 Imports SubSonic
-Imports MilaLia.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Data
 
 Namespace Services
 Partial Public Class ImpressoesServicesNew

@@ -1,11 +1,11 @@
 Imports InovarRecorrenteDAL.DAL
-Imports MilaLia.Core.Extensions.Text
+Imports InovarMais.Core.Extensions.Text
 Imports InovarRecorrenteDAL.DALIDENT
-Imports MilaLia.Core
+Imports InovarMais.Core
 Imports RecorrenteService.DALDTOs
-Imports MilaLia.Core.Extensions
-Imports MilaLia.Core.Extensions.Data
-Imports MilaLia.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 
 Namespace Services
 Partial Public Class ImpressoesServicesNew

@@ -1,9 +1,9 @@
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioRecorrenteDAL.DALIDENT
-Imports GalmelioMais.Core.Utils
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.DALIDENT
+Imports InovarMais.Core.Utils
 
 Namespace Services
 Partial Public Class ImpressoesServicesNew

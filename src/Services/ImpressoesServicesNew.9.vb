@@ -1,11 +1,11 @@
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Collections
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarMais.Core
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioRecorrenteDAL.SubSonicHelper
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL.SubSonicHelper
 
 
 Namespace Services

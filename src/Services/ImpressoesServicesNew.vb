@@ -1,8 +1,8 @@
 Imports RecorrenteService.DALDTOs
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
-Imports GalmelioMais.Core
-Imports GalmelioMais.Core.Interfaces
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
+Imports InovarMais.Core
+Imports InovarMais.Core.Interfaces
 Imports ServiceStack.Text
 
 Imports System.Web

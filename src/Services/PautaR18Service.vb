@@ -1,12 +1,12 @@
 Imports Recorrente
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DALIDENT
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DALIDENT
+Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
-Imports GalmelioMais.Core.SQL
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioMais.Core.Extensions.Collections
+Imports InovarMais.Core.SQL
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Data
+Imports InovarMais.Core.Extensions.Collections
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

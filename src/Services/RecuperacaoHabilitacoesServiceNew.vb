@@ -1,14 +1,14 @@
-Imports GalmelioRecorrenteDAL
-Imports GalmelioRecorrenteDAL.DAL
+Imports InovarRecorrenteDAL
+Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
 Imports System.Collections.Generic
 Imports SubSonic.Utilities
 Imports System.Linq
-Imports GalmelioMais.Core.Extensions
-Imports GalmelioMais.Core.Extensions.Collections
-Imports GalmelioMais.Core.Extensions.Data
-Imports GalmelioRecorrenteDAL.CustomDAL
-Imports GalmelioMais.Core.Extensions.Utilities
+Imports InovarMais.Core.Extensions
+Imports InovarMais.Core.Extensions.Collections
+Imports InovarMais.Core.Extensions.Data
+Imports InovarRecorrenteDAL.CustomDAL
+Imports InovarMais.Core.Extensions.Utilities
 Imports RecorrenteService.DALDTOs
 
 Namespace Services

@@ -3,7 +3,7 @@ Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
 Imports System.Collections.Generic
 Imports System.Data
-Imports RecorrenteService.UtilService
+Imports RecorrenteService.Services.UtilService
 
 Namespace Services
 Public Class RegistoDisciplinarService
