@@ -132,7 +132,7 @@ Namespace Services
             Dim lAlincUtilizadas As New List(Of Alinea)
 
             For Each dr As DataRow In dtMat.Rows
-                Dim c As New co With {.fore = Me, .pfv = disc}
+                Dim c As New co With {.fore = Me, .pfv = disc, .periodo = periodo}
                 c.Idaluno = dr(Matricula.Columns.Fk_Aluno)
                 Dim idmat, numOrd As Integer
                 idmat = dr(Matricula.Columns.Pk_Matricula)
@@ -189,7 +189,7 @@ Namespace Services
                         ' Fk_Alinea must exist in lAlincs, because il.Sigla is read without a
                         ' check.
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
+                            Dim m1 As New co.M1 With {.pfv = disc, .periodo = periodo}
                             m1.IdAl = ldmh.Find(AddressOf m1.fi).Fk_Alinea
                             If Not m1.IdAl = 0 Then
                                 Dim il As Alinea = lAlincs.Find(AddressOf m1.fill)
