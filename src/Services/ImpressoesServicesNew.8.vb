@@ -99,7 +99,7 @@ Namespace Services
                 .OrderAsc(InovarRecorrenteDAL.DALIDENT.IdentAluno.Columns.Nome) _
                 .ExecuteAsCollection(Of InovarRecorrenteDAL.DALIDENT.IdentAlunoCollection)().GetList()
 
-            Dim listaAlinea = (New DAL.AlineaCollection).Load.GetList
+            Dim listaAlinea = (New AlineaCollection).Load.GetList
             Dim listaAlineaAuxiliar As New List(Of Alinea)
 
             Dim sb As String
@@ -120,7 +120,7 @@ Namespace Services
                 ' A grade stored as "0" stands for an item code rather than a mark. It is shown by
                 ' that item's Sigla. If no item matches, "0" is printed.
                 If (nota = "0") Then
-                    Dim alineaAux = listaAlinea.Find(Function(x) x.Pk_Alinea = idAlinea)
+                    Dim alineaAux = listaAlinea.Find(Function(x) x.Pk_Alineas = idAlinea)
                     If (alineaAux IsNot Nothing) Then
                         nota = alineaAux.Sigla
                         ' The same Alinea instance from listaAlinea is added once for every
