@@ -162,7 +162,7 @@ Namespace Services
 
                 ' More than one row with the same subject, component and option group means the
                 ' subject is split into shifts. A missing option group is compared as 0.
-                If _disc.Tables(0).Select("IDDisciplina = " & CInt(row("IDDisciplina")) & " AND IDComponenteFormacao = " & idcompformacao & " AND IDGrupoOpcaoDisciplinar = " & row.Try("IDGrupoOpcaoDisciplinar", 0)).Length > 1 Then
+                If _disc.Tables(0).Select("IDDisciplina = " & CInt(row("IDDisciplina")) & " AND IDComponenteFormacao = " & idcompformacao & " AND ISNULL(IDGrupoOpcaoDisciplinar, 0) = " & row.Try("IDGrupoOpcaoDisciplinar", 0)).Length > 1 Then
 
                     ' Only the first row of each split subject adds an extra "(T. Turnos)" entry.
                     ' It has shift number 0 and offer-shift id 0, and it is listed before that
