@@ -25,6 +25,10 @@ Namespace DALIDENT
         Public Shared Function [Select]() As [Select]
             Return New [Select]()
         End Function
+
+        Public Shared Function [Select](ParamArray columns As String()) As [Select]
+            Return New [Select](columns)
+        End Function
     End Class
 End Namespace
 

@@ -17,9 +17,9 @@ Namespace Services
             Dim notificacoesRecebidas = New NotificacaoProfessorCollection().Where(NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional, idProfessorProf).Load.GetList()
             Dim notificacoesEnviadas = New NotificacaoProfessorCollection().Where(NotificacaoProfessor.Columns.Fk_ProfessorProfissional, idProfessorProf).Load.GetList()
 
-            tabelaProfDestinatario = DB.Select("Distinct " & NotificacaoProfessor.Columns.Data, NotificacaoProfessor.Columns.Fk_ProfessorAlunos, NotificacaoProfessor.Columns.Fk_ProfessorProfissional).From(NotificacaoProfessor.Schema).Where(NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional).IsEqualTo(idProfessorProf).And(NotificacaoProfessor.Columns.ApagadoDestinatario).IsEqualTo(0).OrderDesc(NotificacaoProfessor.Columns.Data).ExecuteDataSet.Tables(0)
+            tabelaProfDestinatario = InovarDal.DALIDENT.DB.Select("Distinct " & NotificacaoProfessor.Columns.Data, NotificacaoProfessor.Columns.Fk_ProfessorAlunos, NotificacaoProfessor.Columns.Fk_ProfessorProfissional).From(NotificacaoProfessor.Schema).Where(NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional).IsEqualTo(idProfessorProf).And(NotificacaoProfessor.Columns.ApagadoDestinatario).IsEqualTo(0).OrderDesc(NotificacaoProfessor.Columns.Data).ExecuteDataSet.Tables(0)
 
-            tabelaProfOrigem = DB.Select("Distinct " & NotificacaoProfessor.Columns.Data, NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioAlunos, NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional).From(NotificacaoProfessor.Schema).Where(NotificacaoProfessor.Columns.Fk_ProfessorProfissional).IsEqualTo(idProfessorProf).And(NotificacaoProfessor.Columns.Apagado).IsEqualTo(0).OrderDesc(NotificacaoProfessor.Columns.Data).ExecuteDataSet.Tables(0)
+            tabelaProfOrigem = InovarDal.DALIDENT.DB.Select("Distinct " & NotificacaoProfessor.Columns.Data, NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioAlunos, NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional).From(NotificacaoProfessor.Schema).Where(NotificacaoProfessor.Columns.Fk_ProfessorProfissional).IsEqualTo(idProfessorProf).And(NotificacaoProfessor.Columns.Apagado).IsEqualTo(0).OrderDesc(NotificacaoProfessor.Columns.Data).ExecuteDataSet.Tables(0)
 
 
             For Each dr As DataRow In tabelaProfDestinatario.Rows
@@ -158,7 +158,7 @@ Namespace Services
 
             Dim p = New ProfessorCollection().Load.GetList
 
-            Dim pDis As List(Of String) = p.Distinct(Professor.Columns.NumeroContribuinte).ToList
+            Dim pDis As List(Of String) = p.Distinct(Of String)(Professor.Columns.NumeroContribuinte).ToList
 
             Dim listaMostrada As New List(Of String)
 
