@@ -40,6 +40,8 @@ Public Module Bridge
         result.CharacterSet = "utf8mb4"
         result.ConvertZeroDateTime = True
         result.AllowUserVariables = True
+        ' The server runs with sql_mode NO_BACKSLASH_ESCAPES (T-SQL string literals): parameters are escaped to match.
+        result.NoBackslashEscapes = True
         Return result.ConnectionString
     End Function
 
