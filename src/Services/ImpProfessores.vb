@@ -132,7 +132,7 @@ Public Class ImpProfessores
             Return
         End If
 
-        InsereProfessorUtilizador(connectionStringFinal, connectionStringUtilFinal, connectionStringIdentFinal, dt.Rows(0)(0), IDProfIdent, Nome, BI, NIF, Email, FKUtilizadorAlunos)
+        InsereProfessorUtilizador(connectionStringFinal, connectionStringUtilFinal, connectionStringIdentFinal, dt.Compute("MAX(PK_professor)", ""), IDProfIdent, Nome, BI, NIF, Email, FKUtilizadorAlunos)
     End Sub
 
     Private Sub InsereProfessorUtilizador(ByVal connectionStringFinal As String, ByVal connectionStringUtilFinal As String, ByVal connectionStringIdentFinal As String, ByVal IDProfessorProf As Integer, ByVal IDProfIdent As Integer, ByVal NomeProfessor As String, ByVal BI As String, ByVal CF As String, ByVal E_Mail As String, ByVal FKUtilizadorAlunos As Integer)

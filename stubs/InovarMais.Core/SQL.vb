@@ -4,8 +4,10 @@ Imports System.Configuration
 
 Public NotInheritable Class SQL
 
-    ''' <summary>Runs the text and returns its first result table (an empty one for a statement without rows).</summary>
+    ''' <summary>Runs the text and returns its first result table (an empty one for a statement without rows, and for
+    ''' empty text, which runs nothing: ImpProfessores reads its non-teaching staff with an empty query).</summary>
     Public Shared Function Q(connectionString As String, sql As String) As DataTable
+        If String.IsNullOrWhiteSpace(sql) Then Return New DataTable()
         Return DbBridge.GetDataSet(connectionString, sql).Tables(0)
     End Function
 
