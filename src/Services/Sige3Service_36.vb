@@ -141,7 +141,7 @@ Public Class Sige3Service_36
             Case "A", "B", "C", "POPHA", "POPHB", "POPH A", "POPH B"
                 For Each escalaoSige In EscaloesSige
                     nEscInovar = Trim(Replace(Replace(escalaoSige.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(nEscInovar) = Trim(Escalao) Then
+                    If UCase(nEscInovar) = UCase(Trim(Escalao)) Then
                         Return escalaoSige
                     End If
                 Next
