@@ -26,7 +26,7 @@ Partial Public Class ImpressoesServicesNew
         dtSumarios.AcceptChanges()
         Dim dsSumarios As New DataSet
 
-        Dim Sql As String = DB.Select(
+        Dim Sql As String = DAL.DB.Select(
         ProfessorSumario.Columns.Pk_ProfessorSumario, _
         ProfessorSumario.Columns.DataSumario, _
         AnoLectivoTempoLectivo.Columns.Pk_AnoLectivoTempoLectivo, _
@@ -152,7 +152,7 @@ Partial Public Class ImpressoesServicesNew
             End If
 
             Dim IDProf As Integer = itmDataRow.Try(ProfessorSumario.Columns.Fk_Professor, 0)
-            Dim prof = tbProfs.Find(Function(p) p.PkProfessor = IDProf)
+            Dim prof = tbProfs.Find(Function(p) p.Pk_Professor = IDProf)
 
             ' A summary whose teacher is not among the loaded teachers is left out of the report,
             ' even though its absences were already looked up.
@@ -185,12 +185,12 @@ Partial Public Class ImpressoesServicesNew
         Dim dsSumarios As New DataSet
 
         If IDMatricula <> 0 Then
-            dsSumarios = DB.Select(Matricula.Columns.Fk_Aluno, MatriculaComportamentoAluno.Columns.Data, Disciplina.Columns.NomeExtenso, MatriculaComportamentoAluno.Columns.Comportamento, MatriculaComportamentoAluno.Columns.Fk_Professor) _
+            dsSumarios = DAL.DB.Select(Matricula.Columns.Fk_Aluno, MatriculaComportamentoAluno.Columns.Data, Disciplina.Columns.NomeExtenso, MatriculaComportamentoAluno.Columns.Comportamento, MatriculaComportamentoAluno.Columns.Fk_Professor) _
                 .From(Matricula.Schema).InnerJoin(MatriculaComportamentoAluno.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(Disciplina.Pk_DisciplinaColumn, MatriculaComportamentoAluno.Fk_DisciplinaColumn) _
                 .Where(MatriculaComportamentoAluno.Columns.Fk_Matricula).IsEqualTo(IDMatricula).ExecuteDataSet()
         Else
-            dsSumarios = DB.Select(Matricula.Columns.Fk_Aluno, MatriculaComportamentoAluno.Columns.Data, Disciplina.Columns.NomeExtenso, MatriculaComportamentoAluno.Columns.Comportamento, MatriculaComportamentoAluno.Columns.Fk_Professor) _
+            dsSumarios = DAL.DB.Select(Matricula.Columns.Fk_Aluno, MatriculaComportamentoAluno.Columns.Data, Disciplina.Columns.NomeExtenso, MatriculaComportamentoAluno.Columns.Comportamento, MatriculaComportamentoAluno.Columns.Fk_Professor) _
                 .From(Matricula.Schema).InnerJoin(MatriculaComportamentoAluno.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(Disciplina.Pk_DisciplinaColumn, MatriculaComportamentoAluno.Fk_DisciplinaColumn) _
                 .Where(MatriculaComportamentoAluno.Columns.Fk_Turma).IsEqualTo(IDTurma).ExecuteDataSet()
@@ -207,7 +207,7 @@ Partial Public Class ImpressoesServicesNew
             Dim ALuno As New IdentAluno(CInt(itmDataRow("FK_Aluno")))
             Dim professorrow As Professor
             Dim IDProf As Integer = itmDataRow.Try(MatriculaComportamentoAluno.Columns.Fk_Professor, 0)
-            professorrow = tbProfs.Find(Function(p) p.PkProfessor = IDProf)
+            professorrow = tbProfs.Find(Function(p) p.Pk_Professor = IDProf)
             ' A note whose teacher is not found is skipped.
             If professorrow Is Nothing Then
                 Continue For
