@@ -139,7 +139,7 @@ Partial Public Class ImpressoesServicesNew
                     Dim RowsFF = rowsFA.Where(Function(p) p(HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina) = m1.Fk_Disciplina AndAlso
                                                 p(HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina) = m1.Fk_GrupoOpcaoDisciplinar)
                     Dim txt As String = ""
-                    For Each rw In RowsFF.OrderBy(Function(r) r)
+                    For Each rw In RowsFF.OrderBy(Function(r) r(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo))
                         txt = txt & rw.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo) & ""
                     Next
                     row.Add(txt)
