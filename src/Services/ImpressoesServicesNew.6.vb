@@ -48,7 +48,9 @@ Namespace Services
             ' must not hold DBNull there.
             dtFaltas.UnNullify()
 
-            Dim lIDsMatricula = dtFaltas.Distinct(LinhaMatricula.Columns.Fk_Matricula)
+            ' Enrolments come from the class roster, so a student whose absences all fall outside the
+            ' range still gets a row.
+            Dim lIDsMatricula = (New TurmaService).DaListaAlunosTurma(idTurma).Select(Function(a) a.IDMatricula).ToList
             Dim lMatriculas = DB.Select().From(Matricula.Schema).Where(Matricula.Columns.Pk_Matricula).In(lIDsMatricula).ExecuteAsCollection(Of MatriculaCollection)().GetList
 
 
