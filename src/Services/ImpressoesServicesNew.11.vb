@@ -32,6 +32,13 @@ Partial Public Class ImpressoesServicesNew
     End Function
 
     ''' <summary>
+    ''' True when the enrolment line is annulled (situation 2) with its situation date on or before DataReferencia.
+    ''' </summary>
+    Private Function EAnulacaoAverbamento(ByVal linha As GalmelioRecorrenteDAL.DAL.LinhaMatricula, ByVal DataReferencia As DateTime) As Boolean
+        Return linha.Fk_SituacaoMatricula = 2 AndAlso linha.DataSituacao <= DataReferencia
+    End Function
+
+    ''' <summary>
     ''' Returns a one-column table ("Foto", byte array) with at most one row.
     ''' </summary>
     Public Function ImprimirFotoAluno(ByVal IDAluno As Integer) As DataTable
@@ -227,7 +234,7 @@ Partial Public Class ImpressoesServicesNew
             ' group, Find takes the first.
             Dim habilitacaoRecorrenteDisciplina2 As GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina = HabilitacoesRecorrenteDisciplina.Find(
                 Function(p)
-                    Return p.Fk_GrupoOpcaoDisciplinar = idGropoOpcaoDisciplinar
+                    Return p.Fk_GrupoOpcaoDisciplina = idGropoOpcaoDisciplinar
                 End Function)
 
 

@@ -90,7 +90,7 @@ Partial Public Class ImpressoesServicesNew
     Public Shared Function DaIdentAlunos(idsAlunos As List(Of Integer)) As Dictionary(Of Integer, DALIDENT.IdentAluno)
         Dim dicRes = New Dictionary(Of Integer, DALIDENT.IdentAluno)
 
-        For Each gr In UtilService.GetSplittedList(idsAlunos)
+        For Each gr In UtilService.GetSplitList(idsAlunos)
             Dim alunosQuery = DALIDENT.DB.Select() _
                                 .From(DALIDENT.IdentAluno.Schema) _
                                 .Where(DALIDENT.IdentAluno.Columns.Pk_IdentAluno).In(gr) _

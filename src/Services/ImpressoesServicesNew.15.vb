@@ -1,6 +1,7 @@
 Imports InovarRecorrenteDAL.DAL
 Imports InovarMais.Core.Extensions.Text
 Imports InovarRecorrenteDAL.DALIDENT
+Imports DB = InovarRecorrenteDAL.DAL.DB
 Imports InovarMais.Core
 Imports RecorrenteService.DALDTOs
 Imports InovarMais.Core.Extensions

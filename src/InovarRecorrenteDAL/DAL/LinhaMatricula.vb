@@ -57,6 +57,15 @@ Namespace DAL
                 SetColumnValue("FK_SituacaoMatricula", value)
             End Set
         End Property
+
+        Public Property DataSituacao As Date
+            Get
+                Return GetColumnValue(Of Date)("DataSituacao")
+            End Get
+            Set(value As Date)
+                SetColumnValue("DataSituacao", value)
+            End Set
+        End Property
     End Class
 
     Public Class LinhaMatriculaCollection
