@@ -210,7 +210,7 @@ Partial Public Class ImpressoesServicesNew
             idMatricula = dataRowDisciplina(GalmelioRecorrenteDAL.DAL.Matricula.Columns.Pk_Matricula)
             idLinhaMatricula = dataRowDisciplina(GalmelioRecorrenteDAL.DAL.LinhaMatricula.Columns.Pk_LinhaMatricula)
             idDisciplina = dataRowDisciplina(GalmelioRecorrenteDAL.DAL.MatrizCurricular.Columns.Fk_Disciplina)
-            idGropoOpcaoDisciplinar = dataRowDisciplina(GalmelioRecorrenteDAL.DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar)
+            idGropoOpcaoDisciplinar = InovarMais.Core.Extensions.Data.DataRows.Try(dataRowDisciplina, GalmelioRecorrenteDAL.DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0)
             ' Type 1 feeds FaltasInjustificadas and type 4 feeds FaltasJustificadas. The query
             ' groups by line and type, so each Select returns at most one row.
             Dim faltasInjustificadas As DataRow() = faltas.Select(GalmelioRecorrenteDAL.DAL.LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & idLinhaMatricula & " AND " & GalmelioRecorrenteDAL.DAL.TempoTipoFaltum.Columns.Fk_TipoFalta & " = 1")
@@ -230,15 +230,14 @@ Partial Public Class ImpressoesServicesNew
             End If
 
 
-            ' Grades are matched by option group, not by subject id. If several records share the
-            ' group, Find takes the first.
+            ' Grades are matched by subject and option group.
             Dim habilitacaoRecorrenteDisciplina2 As GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina = HabilitacoesRecorrenteDisciplina.Find(
                 Function(p)
-                    Return p.Fk_GrupoOpcaoDisciplina = idGropoOpcaoDisciplinar
+                    Return p.Fk_Disciplina = idDisciplina AndAlso p.Fk_GrupoOpcaoDisciplina = idGropoOpcaoDisciplinar
                 End Function)
 
 
-            ' Lines with no grade record for their option group get no row on the sheet.
+            ' Lines with no grade record for their subject get no row on the sheet.
             If habilitacaoRecorrenteDisciplina2 Is Nothing Then
                 Continue For
             End If

@@ -104,14 +104,14 @@ Partial Public Class ImpressoesServicesNew
                     discProf = prof.Nome
                 End If
 
-                ' Only rows with an active teacher assignment are printed. The key is still
-                ' recorded on the next step whether or not the row was printed.
+                ' Only rows with an active teacher assignment are printed, and only those record
+                ' the key.
                 If discProfList.Contains(discProf) = False AndAlso CBool(rowOrdem("ProfessorActivo")) Then
                     dtProfessorPassadoParaImpressao.Rows.Add(rowOrdem("Nome"), prof.Nome, "")
                     dtProfessorPassadoParaImpressao.AcceptChanges()
+                    discProfList.Add(discProf)
                 End If
 
-                discProfList.Add(discProf)
             Next
 
             If ActaDireccaoTurma Then

@@ -75,7 +75,7 @@ Partial Public Class ImpressoesServicesNew
 
         dt.AcceptChanges()
 
-        dt.Sort("Nome")
+        dt = dt.Sort("Nome").ToTable()
 
         Return dt
 
