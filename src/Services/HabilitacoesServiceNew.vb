@@ -219,8 +219,8 @@ Public Class HabilitacoesServiceNew
     Sub GuardaModulos(lModulosParaGuardar As List(Of DTOHabilitacaoDisciplinaModulo), user As String)
         For Each m In lModulosParaGuardar
             ' Loading by key and setting only these fields leaves the other columns as stored,
-            ' such as Fk_Modulo and ProvaRecuperacao.
-            Dim habModulo = New HabilitacoesRecorrenteDisciplinasModulo(m.PK_HabilitacaoDisciplinaModulo) With {.Nota = m.Nota, .DataNota = m.DataNota, .NotaEquivalencia = m.NotaEquivalencia, .Fk_Situacao = m.FK_Situacao, .AprovacaoAdministrativa = m.AprovacaoAdm}
+            ' such as Fk_Modulo.
+            Dim habModulo = New HabilitacoesRecorrenteDisciplinasModulo(m.PK_HabilitacaoDisciplinaModulo) With {.Nota = m.Nota, .DataNota = m.DataNota, .NotaEquivalencia = m.NotaEquivalencia, .ProvaRecuperacao = m.ProvaRecuperacao, .Fk_Situacao = m.FK_Situacao, .AprovacaoAdministrativa = m.AprovacaoAdm}
             habModulo.Save(Left(user, 50))
         Next
     End Sub
