@@ -68,9 +68,8 @@ Namespace Services
 
             Dim lAlunos = lmat.Distinct(Matricula.Columns.Fk_Aluno)
 
-            ' Snapshot taken once, before the loop. A student is skipped only if a qualification
-            ' record existed before this method started; records created inside the loop are not
-            ' added to this list.
+            ' Snapshot taken once, before the loop; each record created inside the loop is added to
+            ' it, so a student with several enrolments gets one record.
             Dim habsExistentes As List(Of HabilitacoesRecorrente) = DB.Select().From(HabilitacoesRecorrente.Schema).Where(HabilitacoesRecorrente.Columns.Fk_Aluno).In(lAlunos).ExecuteAsCollection(Of HabilitacoesRecorrenteCollection)().GetList()
             Dim dMatriculaCurso As Dictionary(Of Integer, Integer) = DaCursoDaMatricula(lMatriculas)
 
@@ -91,6 +90,7 @@ Namespace Services
                 End If
 
                 srv.CriaCurriculoNasHabilitacoes(idCurso, idAluno)
+                habsExistentes.Add(New HabilitacoesRecorrente(HabilitacoesRecorrente.Columns.Fk_Aluno, idAluno))
                 Dim lHab As List(Of DTOHabilitacaoDoAluno) = srv.DaListaHabilitacoesDoAluno(idAluno)
 
                 ' Assumes CriaCurriculoNasHabilitacoes produced a qualification for this course;
