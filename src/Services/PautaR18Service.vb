@@ -1,6 +1,6 @@
 Imports Recorrente
 Imports InovarRecorrenteDAL
-Imports InovarRecorrenteDAL.DALIDENT
+'Imports InovarRecorrenteDAL.DALIDENT
 Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
 Imports InovarMais.Core.SQL
@@ -369,7 +369,7 @@ Public Class PautaR18Service
             .InnerJoin(HabilitacoesRecorrenteDisciplinasModulo.Fk_HabilitacoesRecorrenteDisciplinasColumn, HabilitacoesRecorrenteDisciplina.Pk_HabilitacoesRecorrenteDisciplinasColumn).BuildSqlStatement
 
         ' The -1 keeps the IN list valid when there are no students.
-        sql &= " Where " & DAL.HabilitacoesRecorrente.Columns.Fk_Aluno & " In (-1," & lIdAlunos.ToCsv & ") "
+        sql &= " Where " & DAL.HabilitacoesRecorrente.Columns.Fk_Aluno & " In (" & lIdAlunos.Prepend(-1).ToCsv & ") "
         Return Q(SubSonicHelper.ConnString.SubsonicProviderHelpers.Recorrente, sql)
     End Function
 
