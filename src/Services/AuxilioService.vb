@@ -228,7 +228,7 @@ Public Class AuxilioService
             Dim codigoInternoCurso2 As Integer = dr2.Rows(0)(DAL.Curso.Columns.CodigoInterno)
             Dim anoTurma As Integer = dr2.Rows(0)(DAL.Turma.Columns.Fk_Ano)
             Dim sh As New HabilitacoesServiceNew
-            sh.CriaCurriculoNasHabilitacoes(codigoInternoCurso2, idAluno)
+            sh.CriaCurriculoNasHabilitacoes(idCurso, idAluno)
             Dim lIdDisciplinaMatricula As New List(Of DALDTOs.DTODisciplinasMatriculaNew)
             For Each drIN As DataRow In dr2.Rows
                 Dim idDisciplina As Integer = drIN(DAL.MatrizCurricular.Columns.Fk_Disciplina)
@@ -240,8 +240,9 @@ Public Class AuxilioService
                 Dim idComponente As Integer = drIN(DAL.MatrizCurricular.Columns.Fk_ComponenteFormacao)
                 lIdDisciplinaMatricula.Add(New DALDTOs.DTODisciplinasMatriculaNew(idDisciplina, idGrupoOpcaoDisciplinar, idLinhaMatricula, idOfertaTurno, idSituacao, New Date(1900, 1, 1), classifFinal, "", 0, idComponente))
             Next
-            ' Read by student id only after CriaCurriculoNasHabilitacoes has run for this student.
-            Dim h As New DAL.HabilitacoesRecorrente(DAL.HabilitacoesRecorrente.Columns.Fk_Aluno, idAluno)
+            ' Read by student and course after CriaCurriculoNasHabilitacoes has run for this student.
+            Dim h As DAL.HabilitacoesRecorrente = DAL.DB.Select.From(DAL.HabilitacoesRecorrente.Schema).Where(DAL.HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(idAluno).And(DAL.HabilitacoesRecorrente.Columns.Fk_Curso).IsEqualTo(idCurso).ExecuteSingle(Of DAL.HabilitacoesRecorrente)()
+            lh.Add(h)
             Dim smat As New MatriculaService
             smat.ActualizaHabilitacoes(idAluno, h.Pk_HabilitacoesRecorrente, lIdDisciplinaMatricula, anoTurma, user)
         Next
