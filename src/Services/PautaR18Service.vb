@@ -1,6 +1,5 @@
 Imports Recorrente
 Imports InovarRecorrenteDAL
-'Imports InovarRecorrenteDAL.DALIDENT
 Imports InovarRecorrenteDAL.DAL
 Imports SubSonic
 Imports InovarMais.Core.SQL
