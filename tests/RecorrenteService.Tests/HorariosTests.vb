@@ -207,7 +207,7 @@ Public Class HorariosTests
         Dim dia As New Date(2026, 3, 10)
         Dim na = Insert("Recorrente", "C_Alineas", "Sigla", "NA", "Descricao", "Não avaliado")
         Dim alunos = {Aluno("Bruno", 102, mat, 0, dia, na), Aluno("Ana", 101, mat, 14, dia, 0), Aluno("Carla", 103, mat, 12, dia.AddDays(-1), 0)}
-        Falta(alunos(0), New Date(2026, 3, 2), 1, 2)
+        Falta(alunos(0), New Date(2026, 3, 2), 1, 1, 2)
         Falta(alunos(0), New Date(2026, 2, 27), 1, 1)
         Falta(alunos(0), dia.AddDays(1), 1, 1)
         Falta(alunos(1), dia, 4, 1)
@@ -228,10 +228,4 @@ Public Class HorariosTests
         Return Insert("Recorrente", "M_LinhaMatricula", "FK_Matricula", matricula, "FK_OfertaTurno", _t1)
     End Function
 
-    Private Sub Falta(linha As Integer, dia As Date, tipo As Integer, tempos As Integer)
-        Dim f = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
-        For t = 1 To tempos
-            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", f, "FK_TipoFalta", tipo, "Tempo", t)
-        Next
-    End Sub
 End Class

@@ -44,13 +44,6 @@ Public Class ImpressoesAlunoTests
         Return disc
     End Function
 
-    Private Shared Sub Falta(linha As Integer, dia As Date, tipo As Integer, tempos As Integer)
-        Dim falta = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
-        For t = 1 To tempos
-            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", falta, "FK_TipoFalta", tipo, "Tempo", t)
-        Next
-    End Sub
-
     Private Shared Function Linhas(dt As DataTable, ParamArray colunas As String()) As String()
         Return dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", colunas.Select(Function(c) CStr(r(c))))).ToArray()
     End Function
@@ -78,7 +71,7 @@ Public Class ImpressoesAlunoTests
         Dim hab = Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", rui)
         Habilitacao(hab, pt, 13, {12, 14.5})
         Habilitacao(hab, ing, 8, {8})
-        Falta(linhaPt, #2/3/2026#, 1, 2)
+        Falta(linhaPt, #2/3/2026#, 1, 1, 2)
         Falta(linhaPt, #3/27/2026#, 4, 1)
         Falta(linhaPt, #4/1/2026#, 1, 1)
 

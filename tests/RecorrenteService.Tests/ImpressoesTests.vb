@@ -50,17 +50,6 @@ Public Class ImpressoesTests
     End Function
 
     ' One absence of type tipo (1 = I, 4 = J) in each of the given periods of the day.
-    Private Shared Sub Falta(linha As Integer, dia As Date, tipo As Integer, ParamArray tempos As Integer())
-        Dim falta = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
-        For Each t In tempos
-            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", falta, "FK_TipoFalta", tipo, "Tempo", t)
-        Next
-    End Sub
-
-    Private Shared Function Coluna(dt As DataTable, nome As String) As String()
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(nome)), "", CStr(r(nome)))).ToArray()
-    End Function
-
     <Fact>
     Public Sub J34_AbsenceNoticeGivesOneRowPerSubjectWithTotalsAndDates()
         Falta(_anaMat, New Date(2026, 2, 13), 1, 1, 2)

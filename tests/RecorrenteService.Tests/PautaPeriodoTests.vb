@@ -34,21 +34,10 @@ Public Class PautaPeriodoTests
         Return linha
     End Function
 
-    Private Sub Falta(linha As Integer, dia As Date, tempos As Integer)
-        Dim falta = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
-        For t = 1 To tempos
-            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", falta, "FK_TipoFalta", 1, "Tempo", t)
-        Next
-    End Sub
-
     Private Function Pauta(comNegativas As Boolean, periodo As Integer, nOrdem As Boolean, ParamArray situacoes As Integer()) As DataTable
         Dim lSit = New List(Of Integer)(If(situacoes.Length = 0, {6}, situacoes))
         If comNegativas Then Return _service.DaListaAvaliacoesAlunosComNegativas(_disc, _turma, True, periodo, 2025, _inicio, _fim, nOrdem, lSit)
         Return _service.DaListaAvaliacoesAlunos(_disc, _turma, True, periodo, 2025, _inicio, _fim, nOrdem, lSit)
-    End Function
-
-    Private Shared Function Coluna(dt As DataTable, nome As String) As String()
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(nome))).ToArray()
     End Function
 
     <Fact>
@@ -57,9 +46,9 @@ Public Class PautaPeriodoTests
         Dim nc = Insert("Recorrente", "C_Alineas", "Sigla", "NC", "Descricao", "Não compareceu")
         Dim rui = Aluno("Rui", 1, {12, 14.5, 0})
         Aluno("Ana", 2, {10, 0, 0}, alinea:=nc)
-        Falta(rui, New Date(2026, 2, 3), 2)
-        Falta(rui, New Date(2026, 3, 27), 1)
-        Falta(rui, New Date(2026, 4, 1), 1)
+        Falta(rui, New Date(2026, 2, 3), 1, 1, 2)
+        Falta(rui, New Date(2026, 3, 27), 1, 1)
+        Falta(rui, New Date(2026, 4, 1), 1, 1)
 
         Dim porNome = Pauta(False, 2, False)
         Assert.Equal({"Ana", "Rui"}, Coluna(porNome, "Nome"))
@@ -85,7 +74,7 @@ Public Class PautaPeriodoTests
         Insert("Recorrente", "M_LinhaMatriculaModulo", "FK_LinhaMatricula", rui, "FK_Modulo", 1, "Nota", 12)
         Insert("Recorrente", "M_LinhaMatriculaModulo", "FK_LinhaMatricula", rui, "FK_Modulo", 2, "Nota", 7)
         Aluno("Ana", 2, {10, 0, 0}, alinea:=nc)
-        Falta(rui, New Date(2026, 1, 5), 2)
+        Falta(rui, New Date(2026, 1, 5), 1, 1, 2)
 
         Dim folha = Pauta(True, 2, True)
         Assert.Equal({"Rui", "Ana"}, Coluna(folha, "Nome"))

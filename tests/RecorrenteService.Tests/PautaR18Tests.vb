@@ -36,13 +36,6 @@ Public Class PautaR18Tests
         Return l
     End Function
 
-    Private Sub Falta(linha As Integer, dia As Date, tipo As Integer, tempos As Integer)
-        Dim f = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
-        For t = 1 To tempos
-            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", f, "FK_TipoFalta", tipo, "Tempo", t)
-        Next
-    End Sub
-
     ' The sheet of period 2 (5/1 to 27/3) for subjects 5 and 6, its rows as "value|value|...".
     Private Function Pauta(nOrdem As Boolean, Optional negativas As Boolean = False) As String()
         Dim lDisc = {5, 6}.Select(Function(d) New DTODisciplinasDaTurma(0, d, 0, "D" & d, 0, 0, 0, 0, 0, "", 0)).ToList()
@@ -58,9 +51,9 @@ Public Class PautaR18Tests
         Insert("Recorrente", "C_Alineas", "Sigla", "ZZ", "Descricao", "Não usada")
         Dim rui = Aluno("Rui", 2, 902)
         Dim l = Disciplina(rui, 5, {0, 0, 0}, {12, 14, 0})
-        Falta(l, #2/3/2026#, 1, 2)
+        Falta(l, #2/3/2026#, 1, 1, 2)
         Falta(l, #3/27/2026#, 4, 1)
-        Falta(l, #4/10/2026#, 1, 3)
+        Falta(l, #4/10/2026#, 1, 1, 2, 3)
         Disciplina(rui, 6, {0, 0, 0}, {11, 0, 0}, 3, #2/10/2026#)
         Disciplina(Aluno("Ana", 10, 901), 5, {0, 0, 0}, {10, 0, 0}, alinea:=nc)
 

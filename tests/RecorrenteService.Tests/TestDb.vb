@@ -47,6 +47,19 @@ Public MustInherit Class DbTest
         Return DbBridge.GetDataSet(Connection(database), sql).Tables(0)
     End Function
 
+    ''' <summary>An absence of the enrolment line on the day, of one type, in the given periods.</summary>
+    Public Shared Sub Falta(linha As Integer, dia As Date, tipo As Integer, ParamArray tempos As Integer())
+        Dim f = Insert("Recorrente", "M_LinhaMatriculaFalta", "FK_LinhaMatricula", linha, "DataFalta", dia)
+        For Each t In tempos
+            Insert("Recorrente", "M_TempoTipoFalta", "FK_LinhaMatriculaFalta", f, "FK_TipoFalta", tipo, "Tempo", t)
+        Next
+    End Sub
+
+    ''' <summary>A column's values as text, "" for NULL.</summary>
+    Public Shared Function Coluna(dt As DataTable, nome As String) As String()
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(nome)), "", CStr(r(nome)))).ToArray()
+    End Function
+
     Public Shared Function Scalar(database As String, sql As String) As Object
         Return Rows(database, sql).Rows(0)(0)
     End Function
