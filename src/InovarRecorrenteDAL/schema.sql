@@ -586,11 +586,6 @@ CREATE TABLE C_EscolasAgrupamento (
     CodigoEscola VARCHAR(20)
 );
 
-CREATE TABLE C_Sala (
-    PK_Sala INT AUTO_INCREMENT PRIMARY KEY,
-    Abreviatura VARCHAR(20)
-);
-
 USE Imagens;
 
 CREATE TABLE I_Imagem (

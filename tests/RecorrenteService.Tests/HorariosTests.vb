@@ -82,7 +82,7 @@ Public Class HorariosTests
         Assert.Equal(_t2, escolhas.Single(Function(d) d.Nome.EndsWith("(T2)")).IDOfertaTurno)
         Assert.Equal(_ocPor, escolhas.Single(Function(d) d.Nome = "Português").IDOfertaCurricular)
 
-        Dim sala = Insert("Ident", "C_Sala", "Abreviatura", "B2")
+        Dim sala = Insert("Recorrente", "C_Sala", "Abreviatura", "B2")
         Aula(_segunda, 1, _tPor, _ocPor, sala)
         Aula(_segunda, 2, _t1, _ocMat)
         Aula(_segunda, 2, _t2, _ocMat, sala)
@@ -156,25 +156,21 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J55_RoomsAreListedSavedAndDeletedWhenUnused()
-        Insert("Ident", "C_Sala", "Abreviatura", "S2")
-        Dim s1 = Insert("Ident", "C_Sala", "Abreviatura", "S1")
-        Dim salas = _service.DaListaDeSalas()
-        Assert.Equal({"S1", "S2"}, salas.Select(Function(s) s.Abreviatura))
-        Assert.Equal(s1, salas(0).PK_Sala)
-        Assert.Equal("S1", salas(0).Sala)
-
+    Public Sub J55_RoomsAreSavedListedUpdatedAndDeletedWhenUnused()
         _service.GravaSalas(New List(Of DTOHorarioSala) From {New DTOHorarioSala(0, "LAB", "Laboratório"), New DTOHorarioSala(0, "GIN", "Ginásio")})
-        Dim lab = CInt(Scalar("Recorrente", "SELECT PK_Sala FROM C_Sala WHERE Abreviatura = 'LAB'"))
+        Dim salas = _service.DaListaDeSalas()
+        Assert.Equal({"GIN", "LAB"}, salas.Select(Function(s) s.Abreviatura))
+        Dim gin = salas(0).PK_Sala, lab = salas(1).PK_Sala
+
         _service.GravaSalas(New List(Of DTOHorarioSala) From {New DTOHorarioSala(lab, "LAB1", "Laboratório 1")})
-        Assert.Equal("LAB1|Laboratório 1", CStr(Scalar("Recorrente", "SELECT CONCAT(Abreviatura, '|', Sala) FROM C_Sala WHERE PK_Sala = " & lab)))
+        Assert.Equal({gin & "|GIN", lab & "|LAB1"}, _service.DaListaDeSalas().Select(Function(s) s.PK_Sala & "|" & s.Abreviatura))
+        Assert.Equal("Laboratório 1", CStr(Scalar("Recorrente", "SELECT Sala FROM C_Sala WHERE PK_Sala = " & lab)))
 
         Insert("Recorrente", "M_HorarioDatas", "FK_Turma", 1, "Data", _segunda, "FK_Sala", lab)
         Assert.False(_service.VerificaPodeApagarSala(lab))
-        Dim gin = CInt(Scalar("Recorrente", "SELECT PK_Sala FROM C_Sala WHERE Abreviatura = 'GIN'"))
         Assert.True(_service.VerificaPodeApagarSala(gin))
         _service.ApagaSala(gin)
-        Assert.Equal("LAB1", CStr(Scalar("Recorrente", "SELECT GROUP_CONCAT(Abreviatura) FROM C_Sala")))
+        Assert.Equal({"LAB1"}, _service.DaListaDeSalas().Select(Function(s) s.Abreviatura))
     End Sub
 
     <Fact>
@@ -182,8 +178,8 @@ Public Class HorariosTests
         NovaTurma()
         Dim ano = CInt(Scalar("Recorrente", "SELECT PK_AnoLectivo FROM C_AnoLectivo"))
         Insert("Recorrente", "C_AnoLectivoTempoLectivo", "FK_AnoLectivo", ano, "Tempo", 3, "HoraInicio", "00:00", "HoraTermo", "00:00")
-        Dim a = Insert("Ident", "C_Sala", "Abreviatura", "A")
-        Dim b = Insert("Ident", "C_Sala", "Abreviatura", "B")
+        Dim a = Insert("Recorrente", "C_Sala", "Abreviatura", "A")
+        Dim b = Insert("Recorrente", "C_Sala", "Abreviatura", "B")
         Aula(_segunda, 1, _t1, _ocMat, a)
         Aula(_segunda, 1, _t2, _ocMat, b)
         Aula(_segunda.AddDays(5), 3, _tPor, _ocPor, a)

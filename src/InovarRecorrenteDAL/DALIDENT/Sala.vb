@@ -1,9 +1,9 @@
 Namespace DALIDENT
-    ''' <summary>A room of the school (table C_Sala).</summary>
+    ''' <summary>A room of the school: Recorrente's table C_Sala, the one DAL.Sala saves and deletes.</summary>
     Public Class Sala
         Inherits ActiveRecord(Of Sala)
 
-        Public Shared ReadOnly Schema As New TableSchema.Table("C_Sala", "PK_Sala", "Ident")
+        Public Shared ReadOnly Schema As New TableSchema.Table("C_Sala", "PK_Sala", "Recorrente")
 
         Public NotInheritable Class Columns
             Public Shared Abreviatura As String = "Abreviatura"
