@@ -70,10 +70,11 @@ Public Class SqlQuery
         Return Me
     End Function
 
-    ''' <summary>A column of one of the query's tables (the FROM table first), table-qualified; other text as it is.</summary>
+    ''' <summary>A column of one of the query's tables (the FROM table first, then the joined ones from last to first),
+    ''' table-qualified; other text as it is.</summary>
     Friend Function ResolveColumn(text As String) As String
         Dim name = text.Trim()
-        For Each t In _tables
+        For Each t In _tables.Take(1).Concat(_tables.Skip(1).Reverse())
             If t.HasColumn(name) Then Return t.QuotedName & ".`" & t.Columns(name).ColumnName & "`"
         Next
         Return text

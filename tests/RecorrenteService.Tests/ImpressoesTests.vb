@@ -173,9 +173,16 @@ Public Class ImpressoesTests
                      {aluno("Aluno"), aluno("Docente"), aluno("Disciplina"), aluno("TextoComportamento"), CStr(aluno("NumProcesso"))})
         Assert.Equal(New Date(2026, 2, 10), aluno("Data"))
 
-        Dim docente = _service.ImprimirComportamentoDocente(_maria, 2025, 0, 0).Rows.Cast(Of DataRow).Single()
-        Assert.Equal({"Maria Silva", "1(10) A", "101", "Conversa"},
-                     {docente("Docente"), docente("Turma"), CStr(docente("NumAluno")), docente("TextoComportamento")})
+        ' Maria's notes are those about the students of her shifts, whoever wrote them; Eva is only in João's T2.
+        Insert("Recorrente", "M_MatriculaComportamentoAluno", "FK_Matricula", _mRui, "FK_Professor", _joao, "Data", New Date(2026, 2, 11), "Comportamento", "Atraso")
+        Insert("Recorrente", "M_MatriculaComportamentoAluno", "FK_Matricula", _mAna, "FK_Professor", 0, "Data", New Date(2026, 2, 12), "Comportamento", "Telemóvel")
+        Dim mEva = Insert("Recorrente", "M_Matricula", "FK_Aluno", Insert("Ident", "I_IdentAluno", "Nome", "Eva", "NumeroProcesso", 103))
+        Linha(mEva, _t2)
+        Insert("Recorrente", "M_MatriculaComportamentoAluno", "FK_Matricula", mEva, "FK_Professor", _maria, "Data", New Date(2026, 2, 13), "Comportamento", "Sem material")
+
+        Dim docente = _service.ImprimirComportamentoDocente(_maria, 2025, 0, 0)
+        Assert.Equal({"Maria Silva|1(10) A|101|Conversa", "Maria Silva|1(10) A|101|Telemóvel", "Maria Silva|1(10) A|102|Atraso"},
+                     docente.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r("Docente"), r("Turma"), r("NumAluno"), r("TextoComportamento"))).OrderBy(Function(x) x))
         Assert.Empty(_service.ImprimirComportamentoDocente(_maria, 2024, 0, 0).Rows)
     End Sub
 
