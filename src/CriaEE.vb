@@ -253,9 +253,8 @@ Public Class CriaEE
         Q &= "VALUES (" & TIPOUSER & ", '" & Replace(NomePAIMAE, "'", " ") & "', '" & Residencia & "', " & CodigoPostal & ", '" & Telefone & "', '" & Replace(TelemovelPAIMAE, "'", "''") & "', '" & FaxPAIMAE & "', '" & Replace(EMAIL, "'", "''") & "', " & NIF & ", " & PaisNacionalidade & ", " & PaisNaturalidade & ", " & DistID & " "
         Q &= ", " & CondID & ", " & FreID & ", " & FormacaoProf & ", " & CodigoSocio & ", " & SituacaoEmpr & ")"
 
-        SQL.X(BdItem.Inovar, Q)
-
-        Q = "SELECT MAX(PK_EncarregadoEducacao) AS Ultimo FROM D_EncarregadoEducacao"
+        ' The new guardian's key is read in the same batch as its insert.
+        Q &= "; SELECT SCOPE_IDENTITY() AS Ultimo"
         DT2 = SQL.Q(BdItem.Inovar, Q)
 
         If DT2.Rows.Count = 0 Then

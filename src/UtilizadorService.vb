@@ -262,8 +262,9 @@ Public Class UtilizadorService
 
         If tmp.Rows.Count = 0 Then
             BD_Ident = False
-            tmp = InovarMais.Core.SQL.Q(connStringUtilizadores, "SELECT FK_Utilizador, Nome FROM NomesUtilizadores WHERE FK_Utilizador IN " & Services.UtilService.BuildIN(lIDUtilizador, ""))
         End If
+        ' Users with no teacher link take their name from NomesUtilizadores.
+        Dim tmpNomes As DataTable = InovarMais.Core.SQL.Q(connStringUtilizadores, "SELECT FK_Utilizador, Nome FROM NomesUtilizadores WHERE FK_Utilizador IN " & Services.UtilService.BuildIN(lIDUtilizador, ""))
 
         Dim dict As New Dictionary(Of Integer, String)
 
@@ -284,14 +285,13 @@ Public Class UtilizadorService
                 dict(IDUtil) = Prof.Nome
             Next
 
-        Else
-            Dim nome As String = ""
-            For Each dr As DataRow In tmp.Rows
-                Dim IDUtil = dr.Try("FK_Utilizador", 0)
-                nome = dr.Try("Nome", "")
-                dict(IDUtil) = nome
-            Next
         End If
+        Dim nome As String = ""
+        For Each dr As DataRow In tmpNomes.Rows
+            Dim IDUtil = dr.Try("FK_Utilizador", 0)
+            nome = dr.Try("Nome", "")
+            If Not dict.ContainsKey(IDUtil) Then dict(IDUtil) = nome
+        Next
 
         Return dict
 
@@ -329,7 +329,9 @@ Public Class UtilizadorService
     End Sub
 
     Public Function checkUtilizadorInovar(Login As String, Passw As String) As Boolean
-        If UCase(Login) = "INOVAR" And ToSHA256(Passw) = "SHA256_PASSWORD_HASH_PLACEHOLDER" Then
+        ' The support account's password hash is a setting of the host; with none set, nobody passes.
+        Dim hashInovar As String = System.Configuration.ConfigurationManager.AppSettings("HashUtilizadorInovar")
+        If UCase(Login) = "INOVAR" And Not String.IsNullOrEmpty(hashInovar) And ToSHA256(Passw) = hashInovar Then
             Return True
         Else
             Return False

@@ -108,7 +108,8 @@ Public Class AuxilioService
             If rows.Length = 0 Then
                 Continue For
             End If
-            ' When several destination shifts match, the first one receives the summaries.
+            ' When several destination shifts match, the first one receives the summaries, unless
+            ' another one has the summaries' teacher.
             Dim dr2 As DataRow = rows(0)
             idDisciplinaTurma2 = dr2(DAL.MatrizCurricular.Columns.Fk_Disciplina)
             idGrupoTurma2 = dr2(DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar)
@@ -147,6 +148,7 @@ Public Class AuxilioService
                         Exit For
                     End If
                     ss.Fk_Professor = idProfessorAula
+                    ss.Fk_OfertaTurno = lrow.First()(DAL.OfertaTurno.Columns.Pk_OfertaTurno)
                 End If
                 'Guardar 
                 ss.Save()
@@ -194,10 +196,10 @@ Public Class AuxilioService
 
     ''' <summary>
     ''' Returns one row per discipline, option group, shift and teacher of the class. Teacher
-    ''' assignments with Activo equal to 0 are left out.
+    ''' assignments with Activo equal to 0 are left out; a shift with no teacher gives teacher 0.
     ''' </summary>
     Private Function DaDTDisciplinas(ByVal idTurma As Integer) As DataTable
-        Dim dr As DataTable = DAL.DB.Select("DISTINCT " & DAL.MatrizCurricular.Columns.Fk_Disciplina, DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, DAL.OfertaTurno.Columns.Pk_OfertaTurno, DAL.ProfessorTurno.Columns.Fk_Professor, DAL.MatrizCurricular.Columns.Pk_MatrizCurricular).From(DAL.MatrizCurricular.Schema).InnerJoin(DAL.OfertaCurricular.Fk_MatrizCurricularColumn, DAL.MatrizCurricular.Pk_MatrizCurricularColumn).InnerJoin(DAL.OfertaTurno.Fk_OfertaCurricularColumn, DAL.OfertaCurricular.Pk_OfertaCurricularColumn).LeftOuterJoin(DAL.ProfessorTurno.Fk_OfertaTurnoColumn, DAL.OfertaTurno.Pk_OfertaTurnoColumn).Where(DAL.OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma).And(DAL.ProfessorTurno.Columns.Activo).IsNotEqualTo(0).ExecuteDataSet().Tables(0)
+        Dim dr As DataTable = DAL.DB.Select("DISTINCT " & DAL.MatrizCurricular.Columns.Fk_Disciplina, DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, DAL.OfertaTurno.Columns.Pk_OfertaTurno, DAL.ProfessorTurno.Columns.Fk_Professor, DAL.MatrizCurricular.Columns.Pk_MatrizCurricular).From(DAL.MatrizCurricular.Schema).InnerJoin(DAL.OfertaCurricular.Fk_MatrizCurricularColumn, DAL.MatrizCurricular.Pk_MatrizCurricularColumn).InnerJoin(DAL.OfertaTurno.Fk_OfertaCurricularColumn, DAL.OfertaCurricular.Pk_OfertaCurricularColumn).LeftOuterJoin(DAL.ProfessorTurno.Fk_OfertaTurnoColumn, DAL.OfertaTurno.Pk_OfertaTurnoColumn).Where(DAL.OfertaCurricular.Columns.Fk_Turma).IsEqualTo(idTurma).AndExpression(DAL.ProfessorTurno.Columns.Activo).IsNotEqualTo(0).Or(DAL.ProfessorTurno.Columns.Activo).IsNull().CloseExpression().ExecuteDataSet().Tables(0)
         Data.DataTables.UnNullify(dr)
         Return dr
     End Function
@@ -214,8 +216,11 @@ Public Class AuxilioService
             Dim idMatricula As Integer = dr(DAL.Matricula.Columns.Pk_Matricula)
             Dim codigoInternoCurso As Integer = dr(DAL.Curso.Columns.CodigoInterno)
             ' Several courses can share an internal code, and only the one flagged CursoOficial is
-            ' used.
+            ' used; with none, the student is skipped.
             Dim curso As DAL.Curso = DAL.DB.Select.From(DAL.Curso.Schema).Where(DAL.Curso.Columns.CodigoInterno).IsEqualTo(codigoInternoCurso).And(DAL.Curso.Columns.CursoOficial).IsNotEqualTo(0).ExecuteSingle(Of DAL.Curso)()
+            If curso Is Nothing Then
+                Continue For
+            End If
             Dim idCurso As Integer = curso.Pk_Curso
             Dim hab As DAL.HabilitacoesRecorrente = lh.Find(Function(x) x.Fk_Aluno = idAluno And x.Fk_Curso = idCurso)
             If Not hab Is Nothing Then
@@ -339,6 +344,11 @@ Public Class AuxilioService
                                 ' Each copy is saved before its source is deleted, so a failing
                                 ' save leaves the source module in place.
                                 mc.Save()
+                                DAL.HabilitacoesRecorrenteDisciplinasModulo.Delete(mod1.Pk_HabilitacoesRecorrenteDisciplinasModulos)
+                            Next
+                        Else
+                            ' Nothing graded: the modules go with the discipline.
+                            For Each mod1 As DAL.HabilitacoesRecorrenteDisciplinasModulo In modulosDisciplinaHab
                                 DAL.HabilitacoesRecorrenteDisciplinasModulo.Delete(mod1.Pk_HabilitacoesRecorrenteDisciplinasModulos)
                             Next
                         End If

@@ -45,8 +45,8 @@ Public Class CursoRecorrenteService
 
     ''' <summary>
     ''' Builds one menu entry per discipline in the student's record for the official course of the
-    ''' class. The list is empty when the class has no offer or the student has no record for that
-    ''' course.
+    ''' class. The list is empty when the class has no offer or official course, or the student has
+    ''' no record for that course.
     ''' </summary>
     Function DaRegistosDaMatriculaHabilitacao(ByVal matricula As DTOMatriculaNew) As List(Of DTOMenuMatriculaNew)
         Dim lMenus As New List(Of DTOMenuMatriculaNew)
@@ -68,6 +68,7 @@ Public Class CursoRecorrenteService
         ' nonzero) with that code is taken.
         Dim cursoObj As Curso = DB.Select().From(Curso.Schema).Where(Curso.Columns.CodigoInterno).IsEqualTo(idCurso) _
             .And(Curso.Columns.CursoOficial).IsNotEqualTo(0).ExecuteSingle(Of Curso)()
+        If cursoObj Is Nothing Then Return lMenus
 
         Dim hab As HabilitacoesRecorrente = DB.Select().From(HabilitacoesRecorrente.Schema).Where(HabilitacoesRecorrente.Columns.Fk_Aluno).IsEqualTo(matricula.FK_Aluno) _
          .And(HabilitacoesRecorrente.Columns.Fk_Curso).IsEqualTo(cursoObj.Pk_Curso).ExecuteSingle(Of HabilitacoesRecorrente)()
@@ -210,7 +211,8 @@ Public Class CursoRecorrenteService
         Dim sitT3 As Integer = 0
 
         ' idAno picks which three module slots are saved: 14 takes Modulo10_x, 15 takes Modulo11_x
-        ' and 16 takes Modulo12_x. Any other value leaves every id and situation at zero.
+        ' and 16 takes Modulo12_x. Any other value leaves every id at zero, and a slot with id zero
+        ' (no module) is not saved.
         Select Case idAno
             Case 14
                 modT1 = hab.Modulo10_1.Pk_HabModulo
@@ -248,9 +250,9 @@ Public Class CursoRecorrenteService
         hdmT3 = New HabilitacoesRecorrenteDisciplinasModulo(modT3)
         hdmT3.Fk_Situacao = sitT3
 
-        lMods.Add(hdmT1)
-        lMods.Add(hdmT2)
-        lMods.Add(hdmT3)
+        If modT1 <> 0 Then lMods.Add(hdmT1)
+        If modT2 <> 0 Then lMods.Add(hdmT2)
+        If modT3 <> 0 Then lMods.Add(hdmT3)
         ' The three modules are saved together in a single batch.
         lMods.BatchSave()
     End Sub

@@ -289,7 +289,7 @@ Public Class HabilitacoesServiceNew
                         lModHab.Add(New DTOHabilitacaoDisciplinaModulo(0, 0, mod2.Pk_ModuloCurricular, 0, New DateTime(1900, 1, 1), False, False, mod2.Designacao, mod2.Codigo, 0, False))
                     Next
                 Case 3
-                    For Each mod3 In lModuloCurricular
+                    For Each mod3 In lModuloCurricular.FindAll(Function(x) IsIn(x.Numero, 1, 2, 3, 4, 5, 6, 7, 8, 9))
                         lModHab.Add(New DTOHabilitacaoDisciplinaModulo(0, 0, mod3.Pk_ModuloCurricular, 0, New DateTime(1900, 1, 1), False, False, mod3.Designacao, mod3.Codigo, 0, False))
                     Next
             End Select
@@ -352,6 +352,10 @@ Public Class HabilitacoesServiceNew
             Dim lModulosDTO As New List(Of DTOHabilitacaoDisciplinaModulo)
             For Each modAluno In lModulosAlunoRec
                 Dim modName As ModuloCurricular = lModulos.Find(Function(x) x.Pk_ModuloCurricular = modAluno.Fk_Modulo)
+                ' As in DaListaHabilitacoesDoAluno, a module missing from the catalogue is left out.
+                If modName Is Nothing Then
+                    Continue For
+                End If
                 lModulosDTO.Add(New DTOHabilitacaoDisciplinaModulo(modAluno.Pk_HabilitacoesRecorrenteDisciplinasModulos, modAluno.Fk_HabilitacoesRecorrenteDisciplinas, modAluno.Fk_Modulo, modAluno.Nota, modAluno.DataNota, modAluno.ProvaRecuperacao, modAluno.NotaEquivalencia, modName.Designacao, modName.Codigo, modAluno.Fk_Situacao, modAluno.AprovacaoAdministrativa))
 
             Next

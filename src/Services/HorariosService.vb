@@ -157,8 +157,8 @@ Namespace Services
                 Dim ligado As String = ""
                 Dim distinto As String = ""
                 ' The subject id and component id are joined as text. For example, 12 and 3 give
-                ' "123".
-                Dim mistura As String = CStr(row("IDDisciplina")) & idcompformacao
+                ' "12-3".
+                Dim mistura As String = CStr(row("IDDisciplina")) & "-" & idcompformacao
 
                 ' More than one row with the same subject, component and option group means the
                 ' subject is split into shifts. A missing option group is compared as 0.

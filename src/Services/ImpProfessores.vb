@@ -78,7 +78,7 @@ Public Class ImpProfessores
 
         For i = 0 To arrStr.Count - 1
             If InStr(UCase(arrStr(i)), UCase("Data Source=")) > 0 Then
-                serverToUse = Replace(arrStr(i), "Data Source=", "")
+                serverToUse = Replace(arrStr(i), "Data Source=", "", , , CompareMethod.Text)
                 Return serverToUse
             End If
         Next
@@ -112,7 +112,7 @@ Public Class ImpProfessores
 
         '13 VALORES
         sqlIns += "VALUES ('" & Replace(Nome, "'", "''") & "', '" & Replace(NomeR, "'", "''") & "', '" & Replace(NIF, "'", "''") & "', '" & Replace(Email, "'", "''") & "', 0, 1, " & _
-        "CONVERT(DATETIME,'" & Date.Now & "', 105), '" & "INOVAR-TRUNCATURA" & "', CONVERT(DATETIME,'" & Date.Now & "', 105), '" & "INOVAR-TRUNCATURA" & "', '" & Replace(Telefone, "'", "''") & "', '" & Replace(BI, "'", "''") & "', 0)"
+        "CONVERT(DATETIME,'" & Date.Now.ToString("dd-MM-yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "', 105), '" & "INOVAR-TRUNCATURA" & "', CONVERT(DATETIME,'" & Date.Now.ToString("dd-MM-yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "', 105), '" & "INOVAR-TRUNCATURA" & "', '" & Replace(Telefone, "'", "''") & "', '" & Replace(BI, "'", "''") & "', 0)"
 
         InovarMais.Core.SQL.X(connectionStringFinal, sqlIns)
 
@@ -157,7 +157,8 @@ Public Class ImpProfessores
         End If
 
         If Trim(Login) = "" Then Login = BI
-        If Trim(Pw) = "" Then Pw = CF
+        ' A new account gets a random password, not the teacher's tax number.
+        If Trim(Pw) = "" Then Pw = System.Web.Security.Membership.GeneratePassword(10, 0)
         NombeUtilizador = NomeProfessor
 
         Dim IdUtilProfissional As Integer = 0

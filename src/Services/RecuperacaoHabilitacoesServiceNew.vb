@@ -79,9 +79,11 @@ Namespace Services
             For Each mat As Matricula In lmat
 
                 Dim idAluno As Integer = mat.Fk_Aluno
-                ' Throws KeyNotFoundException if the enrolment has no line that joins through to a
-                ' course.
-                Dim idCurso As Integer = dMatriculaCurso(mat.Pk_Matricula)
+                ' An enrolment with no line that joins through to a course is skipped.
+                Dim idCurso As Integer
+                If Not dMatriculaCurso.TryGetValue(mat.Pk_Matricula, idCurso) Then
+                    Continue For
+                End If
 
                 Dim hab2 = habsExistentes.Find(Function(x) x.Fk_Aluno = idAluno)
                 'se já existir uma habilitacao para o aluno não faz nada.
@@ -275,7 +277,7 @@ Namespace Services
                     ' Uses the first matching row, and the query has no ORDER BY. If the student
                     ' has several lines for the same subject and option group, which line's final
                     ' grade wins is not fixed.
-                    dRow.ClassificacaoFinal = us.TryGetValue(Of Integer)(dRowData(0)(DAL.LinhaMatricula.Columns.ClassificacaoFinal), 0)
+                    dRow.ClassificacaoFinal = us.TryGetValue(Of Double)(dRowData(0)(DAL.LinhaMatricula.Columns.ClassificacaoFinal), 0)
 
                     For Each mod_ As DTOHabilitacaoDisciplinaModulo In dRow.ListaModulos
                         Dim idMod As Integer = mod_.FK_Modulo
@@ -285,7 +287,7 @@ Namespace Services
                             Continue For
                         End If
 
-                        mod_.Nota = us.TryGetValue(Of Integer)(mRow.Item("Nota"), 0)
+                        mod_.Nota = us.TryGetValue(Of Double)(mRow.Item("Nota"), 0)
                         mod_.DataNota = us.TryGetValue(Of DateTime)(mRow.Item("DataNota"), New DateTime(1900, 1, 1))
                         mod_.NotaEquivalencia = us.TryGetValue(Of Boolean)(mRow.Item("NotaPorEquivalencia"), False)
                         mod_.ProvaRecuperacao = us.TryGetValue(Of Boolean)(mRow.Item("ProvaRecuperacao"), False)

@@ -59,6 +59,7 @@ Public Module Bridge
             Dim code = parts(i)
             code = Regex.Replace(code, "\[([^\]]*)\]", "`$1`")
             code = Regex.Replace(code, "\bGETDATE\s*\(\s*\)", "NOW()", RegexOptions.IgnoreCase)
+            code = Regex.Replace(code, "\bSCOPE_IDENTITY\s*\(\s*\)", "LAST_INSERT_ID()", RegexOptions.IgnoreCase)
             code = Regex.Replace(code, "\bDELETE\s+(?!FROM\b)", "DELETE FROM ", RegexOptions.IgnoreCase)
             code = Regex.Replace(code, "\bUSE\s+master\s+", "", RegexOptions.IgnoreCase)
             code = Regex.Replace(code, "\bsysdatabases\b", "(SELECT SCHEMA_NAME AS name FROM information_schema.SCHEMATA) AS sysdatabases", RegexOptions.IgnoreCase)

@@ -56,6 +56,24 @@ Public Class SqlQuery
         Return c
     End Function
 
+    ''' <summary>Opens a parenthesis, closed by CloseExpression, with this condition first.</summary>
+    Public Function AndExpression(columnName As String) As Constraint
+        Dim c = [And](columnName)
+        c.Opens = True
+        Return c
+    End Function
+
+    Public Function [Or](columnName As String) As Constraint
+        Dim c = [And](columnName)
+        c.Conjunction = " OR "
+        Return c
+    End Function
+
+    Public Function CloseExpression() As SqlQuery
+        _constraints.Last().Closes = True
+        Return Me
+    End Function
+
     Public Function OrderAsc(ParamArray columns As String()) As SqlQuery
         For Each c In columns
             _orders.Add(ResolveColumn(c) & " ASC")
@@ -103,7 +121,13 @@ Public Class SqlQuery
 
     Private Function WhereClause(parameters As Dictionary(Of String, Object)) As String
         If _constraints.Count = 0 Then Return ""
-        Return " WHERE " & String.Join(" AND ", _constraints.Select(Function(c) c.ToSql(parameters)))
+        Dim sb As New StringBuilder(" WHERE ")
+        For i = 0 To _constraints.Count - 1
+            Dim c = _constraints(i)
+            If i > 0 Then sb.Append(c.Conjunction)
+            sb.Append(If(c.Opens, "(", "") & c.ToSql(parameters) & If(c.Closes, ")", ""))
+        Next
+        Return sb.ToString()
     End Function
 
     Friend Function BuildCommand(parameters As Dictionary(Of String, Object)) As String
@@ -202,6 +226,8 @@ Public Class Constraint
     Private ReadOnly _column As String
     Private _operator As String
     Private _values As Object()
+    Friend Conjunction As String = " AND "
+    Friend Opens, Closes As Boolean
 
     Friend Sub New(query As SqlQuery, column As String)
         _query = query
@@ -220,6 +246,10 @@ Public Class Constraint
 
     Public Function IsNotEqualTo(value As Object) As SqlQuery
         Return Compare("<>", value)
+    End Function
+
+    Public Function IsNull() As SqlQuery
+        Return Compare("=", DBNull.Value)
     End Function
 
     Public Function IsGreaterThan(value As Object) As SqlQuery

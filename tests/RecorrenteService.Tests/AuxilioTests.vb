@@ -40,19 +40,22 @@ Public Class AuxilioTests
         Turma("C", 2024, 16)
         Dim port = Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Português"), "FK_GrupoOpcaoDisciplinar", 0)
         Dim ing = Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Inglês"), "FK_GrupoOpcaoDisciplinar", 0)
+        Dim fil = Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Filosofia"), "FK_GrupoOpcaoDisciplinar", 0)
         Dim portDe = Turno(de, port, 100), ingDe = Turno(de, ing, 101), portPara = Turno(para, port, 100), ingPara = Turno(para, ing, 102)
-        Dim mAna = Matricula(Insert("Ident", "I_IdentAluno", "Nome", "Ana"), 0, portDe, ingDe)
+        ' Filosofia has no teacher yet in class B.
+        Dim filDe = Turno(de, fil, 103), filPara = Turno(para, fil)
+        Dim mAna = Matricula(Insert("Ident", "I_IdentAluno", "Nome", "Ana"), 0, portDe, ingDe, filDe)
         Dim mRui = Matricula(Insert("Ident", "I_IdentAluno", "Nome", "Rui"), 0, portDe, ingDe)
         Dim sumario = Sub(t As Integer, p As Integer, n As Integer) Insert("Recorrente", "M_ProfessorSumario", "FK_Turma", de, "FK_OfertaTurno", t, "FK_Professor", p, "NumeroSumario", n)
         sumario(portDe, 100, 1) : sumario(portDe, 100, 2) : sumario(ingDe, 101, 1)
 
-        Assert.Equal({ing & "|Inglês", port & "|Português"}, Valores(_srv.DaListaDisciplinasDaTurma(de), "ID", "Disciplina").OrderBy(Function(s) s.Substring(s.IndexOf("|"c))))
+        Assert.Equal({fil & "|Filosofia", ing & "|Inglês", port & "|Português"}, Valores(_srv.DaListaDisciplinasDaTurma(de), "ID", "Disciplina").OrderBy(Function(s) s.Substring(s.IndexOf("|"c))))
         Assert.Equal({de & "|10º A", para & "|11º B"}, Valores(_srv.DaTurmaParaAuxilioMT(2025), "Key", "Value"))
         Assert.Equal({mAna & "|Ana", mRui & "|Rui"}, Valores(_srv.DaListaAlunos(de), "IDMatricula", "Nome"))
 
         _srv.FazMudanca(New List(Of Integer) From {mAna}, de, para, New List(Of Integer) From {port, ing}, "admin")
 
-        Assert.Equal({portPara & "|" & mAna, ingPara & "|" & mAna, portDe & "|" & mRui, ingDe & "|" & mRui},
+        Assert.Equal({portPara & "|" & mAna, ingPara & "|" & mAna, filPara & "|" & mAna, portDe & "|" & mRui, ingDe & "|" & mRui},
                      Valores(Rows("Recorrente", "SELECT * FROM M_LinhaMatricula ORDER BY FK_Matricula, PK_LinhaMatricula"), "FK_OfertaTurno", "FK_Matricula"))
         ' Português has the same teacher in both classes: its summaries move; Inglês's teacher has no shift in B: they stay.
         Assert.Equal({para & "|" & portPara & "|100|1", para & "|" & portPara & "|100|2", de & "|" & ingDe & "|101|1"},
@@ -70,6 +73,9 @@ Public Class AuxilioTests
         Dim m = Matricula(5, 0, Turno(t11, port, curso:=curso), Turno(t11, mat, curso:=curso))
         Matricula(6, 0, Turno(t11, port, curso:=curso))
         Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", 6, "FK_Curso", curso)
+        ' A student of a course with no official course of its code gets no record.
+        Dim electronica = Catalogo.Curso("Electrónica", 9, False)
+        Matricula(7, 0, Turno(t11, Catalogo.Disciplina(electronica, "Física", 0, 3, 15), curso:=electronica))
         DbBridge.Execute(Connection("Recorrente"), "UPDATE M_LinhaMatricula l JOIN M_OfertaTurno t ON t.PK_OfertaTurno = l.FK_OfertaTurno SET ClassificacaoFinal = 14 WHERE FK_Matricula = " & m & " AND FK_OfertaCurricular = (SELECT MIN(PK_OfertaCurricular) FROM M_OfertaCurricular)")
         Insert("Recorrente", "M_LinhaMatriculaModulo", "FK_LinhaMatricula", Scalar("Recorrente", "SELECT MAX(PK_LinhaMatricula) FROM M_LinhaMatricula WHERE FK_Matricula = " & m), "FK_Modulo", 4, "Nota", 12)
 
@@ -112,8 +118,9 @@ Public Class AuxilioTests
 
         _srv.Unificacao()
 
-        ' Higher grades replace the main ones, a graded subject missing from the main record is copied, the rest goes.
+        ' Higher grades replace the main ones, a graded subject missing from the main record is copied, the rest goes,
+        ' an ungraded subject's modules too.
         Assert.Equal({"5|20|1|13|1|12|0", "5|20|1|13|2|8|0", "5|20|2|0|1|0|0", "5|20|2|0|2|11|0", "6|3|1||1|9|"}, Registos())
-        Assert.Equal(3, CInt(Scalar("Recorrente", "SELECT COUNT(*) FROM M_HabilitacoesRecorrente")))
+        Assert.Equal({3, 5}, {CInt(Scalar("Recorrente", "SELECT COUNT(*) FROM M_HabilitacoesRecorrente")), CInt(Scalar("Recorrente", "SELECT COUNT(*) FROM M_HabilitacoesRecorrenteDisciplinasModulos"))})
     End Sub
 End Class

@@ -46,6 +46,11 @@ Public Class CursoRecorrenteTests
         Assert.Equal({4, 15, 0}, {menu(1).Modulo11_1.Fk_Modulo, menu(1).Modulo11_1.Nota, menu(1).Modulo12_1.Pk_HabModulo})
         Assert.Equal({1, 9}, {menu(2).Modulo10_1.Fk_Modulo, menu(2).Modulo12_3.Fk_Modulo})
 
+        ' A class of a course with no official course of its code gives an empty menu.
+        Dim turmaSemOficial = Insert("Recorrente", "M_Turma", "Designacao", "10E", "AnoLectivo", 2025, "FK_Ano", 14)
+        Insert("Recorrente", "M_OfertaCurricular", "FK_Turma", turmaSemOficial, "FK_MatrizCurricular", Catalogo.Matriz(Catalogo.Curso("Electrónica", 9, False), _port, 0, 1, 14))
+        Assert.Empty(srv.DaRegistosDaMatriculaHabilitacao(New DTOMatriculaNew With {.PK_Matricula = 41, .FK_Aluno = 5, .FK_Turma = turmaSemOficial}))
+
         ' The second form adds subjects of the student's other records that the official one lacks, and shows a
         ' module's situation only for subjects of the enrolment whose line is in situation 2, 3 or 4.
         Dim outro = Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", 5, "FK_Curso", Catalogo.Curso("Multimédia", 8, True))
@@ -61,9 +66,12 @@ Public Class CursoRecorrenteTests
     Public Sub J30_SituationsChosenInTheMenuAreSavedForTheClassYear()
         Dim matricula = NovaMatricula()
         Dim srv As New CursoRecorrenteService(_oficial)
-        Dim mat = srv.DaRegistosDaMatriculaHabilitacao(matricula)(1)
+        Dim menu = srv.DaRegistosDaMatriculaHabilitacao(matricula)
+        Dim mat = menu(1)
         mat.Modulo10_1.Fk_Situacao = 3 : mat.Modulo11_1.Fk_Situacao = 2 : mat.Modulo11_3.Fk_Situacao = 4
         srv.GuardaSituacaoHabilitacoes(mat, 15)
+        ' Português has no year-10 modules: its empty slots save nothing.
+        srv.GuardaSituacaoHabilitacoes(menu(0), 14)
 
         Dim lido = _habs.DaHabilitacaoDoAluno(_hab.PK_HabilitacoesRecorrente).ListaDisciplinasHabilitacao(1)
         Assert.Equal({0, 0, 0, 2, 0, 4}, lido.ListaModulos.Select(Function(m) m.FK_Situacao))

@@ -69,9 +69,13 @@ Public Class HabilitacoesTests
     <Fact>
     Public Sub J21_RecordsOfAStudentOfficialCoursesAndSubjectsMissingFromARecord()
         Dim curso = Informatica()
+        ' A catalogue module beyond 9, which no subject of up to three distributions takes.
+        Insert("Recorrente", "C_ModuloCurricular", "PK_ModuloCurricular", 10, "Numero", 10, "Codigo", "M10", "Designacao", "Módulo 10")
         Catalogo.Curso("Informática (plano antigo)", 7, False)
         Dim hab = Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", 5, "FK_Curso", curso, "NomeCurso", "Informática", "MediaCurso", 14.5)
-        Catalogo.DisciplinaHab(hab, _port, 0, "Português", 12, 0, 15)
+        Dim hdPort = Catalogo.DisciplinaHab(hab, _port, 0, "Português", 12, 0, 15)
+        ' A module whose catalogue entry is missing is left out.
+        Insert("Recorrente", "M_HabilitacoesRecorrenteDisciplinasModulos", "FK_HabilitacoesRecorrenteDisciplinas", hdPort, "FK_Modulo", 99)
         Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", 6, "FK_Curso", curso)
 
         Dim registo = Assert.Single(_srv.DaListaHabilitacoesDoAluno(5))
@@ -190,10 +194,10 @@ Public Class HabilitacoesTests
         Return matrizes.Select(Function(m) Insert("Recorrente", "M_OfertaTurno", "FK_OfertaCurricular", Insert("Recorrente", "M_OfertaCurricular", "FK_Turma", t, "FK_MatrizCurricular", m))).ToArray()
     End Function
 
-    ' An enrolment of the student with one line per shift offering (final grades 14, 12); returns the lines.
+    ' An enrolment of the student with one line per shift offering (final grades 14,5 and 12,5); returns the lines.
     Private Function Matricula(aluno As Integer, ofertas As Integer()) As Integer()
         Dim m = Insert("Recorrente", "M_Matricula", "FK_Aluno", aluno)
-        Return ofertas.Select(Function(o, i) Insert("Recorrente", "M_LinhaMatricula", "FK_Matricula", m, "FK_OfertaTurno", o, "FK_SituacaoMatricula", 6, "ClassificacaoFinal", 14 - 2 * i)).ToArray()
+        Return ofertas.Select(Function(o, i) Insert("Recorrente", "M_LinhaMatricula", "FK_Matricula", m, "FK_OfertaTurno", o, "FK_SituacaoMatricula", 6, "ClassificacaoFinal", 14.5 - 2 * i)).ToArray()
     End Function
 
     ' A module grade of the old enrolment model.
@@ -213,11 +217,13 @@ Public Class HabilitacoesTests
         Habilitacao(linhas(0))
         ' A second enrolment of the student in the course gives no second record.
         Habilitacao(Matricula(5, ofertas)(0))
-        NotaAntiga(linhas(0), 1, 12)
+        NotaAntiga(linhas(0), 1, 12.5)
         NotaAntiga(linhas(0), 2, 16, True)
         NotaAntiga(linhas(1), 4, 10)
         ' A student with module grades but no Habilitacao row gets a record from the second pass.
         NotaAntiga(Matricula(6, ofertas)(1), 1, 11)
+        ' An enrolment with a Habilitacao row and no lines is skipped.
+        Insert("Recorrente", "M_Habilitacao", "FK_Matricula", Insert("Recorrente", "M_Matricula", "FK_Aluno", 8))
 
         Dim srv As New RecuperacaoHabilitacoesServiceNew()
         srv.CallStuff("secretaria")
@@ -226,8 +232,8 @@ Public Class HabilitacoesTests
         Assert.Equal({_oficial.ToString(), "Informática"}, {hab.FK_Curso.ToString(), hab.NomeCurso})
         Dim port = hab.ListaDisciplinasHabilitacao(0)
         Dim mat = hab.ListaDisciplinasHabilitacao(1)
-        Assert.Equal({14, 12}, {port.ClassificacaoFinal, mat.ClassificacaoFinal})
-        Assert.Equal({12, 16, 0}, port.ListaModulos.Select(Function(m) m.Nota))
+        Assert.Equal({14.5, 12.5}, {port.ClassificacaoFinal, mat.ClassificacaoFinal})
+        Assert.Equal({12.5, 16, 0}, port.ListaModulos.Select(Function(m) m.Nota))
         Assert.Equal({6, 6, 0}, port.ListaModulos.Select(Function(m) m.FK_Situacao))
         Assert.True(port.ListaModulos(1).NotaEquivalencia And port.ListaModulos(1).ProvaRecuperacao)
         Assert.Equal(#6/10/2024#, port.ListaModulos(0).DataNota)

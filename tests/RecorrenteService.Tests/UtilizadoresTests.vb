@@ -42,10 +42,13 @@ Public Class UtilizadoresTests
         Dim prof = Insert("Ident", "D_Professor", "Nome", "Maria Lopes", "Apagado", 0)
         Insert("Ident", "D_LigacaoUtilizadorProfessor", "FK_Professor", prof, "FK_Utilizador", 7)
         Insert("Utilizadores", "NomesUtilizadores", "FK_Utilizador", 7, "Nome", "Maria")
+        Insert("Utilizadores", "NomesUtilizadores", "FK_Utilizador", 8, "Nome", "Secretaria")
 
         Assert.Equal("Maria", InovarMembership.GetUserName(7))
         Assert.Equal("Maria", _service.GetNomeUtilizador(7))
-        Assert.Equal("Maria Lopes", _service.GetListNomeUtilizador({7, 8}.ToList())(7))
+        ' A user without a teacher link in the same list keeps the name from the users database.
+        Dim nomes = _service.GetListNomeUtilizador({7, 8}.ToList())
+        Assert.Equal({"Maria Lopes", "Secretaria"}, {nomes(7), nomes(8)})
         Assert.Equal({prof}, _service.GetListIDProfsComUtilizador())
     End Sub
 
@@ -108,8 +111,10 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J06_TheFixedSupportLoginIsRefused()
+    Public Sub J06_TheSupportLoginPassesOnlyWithThePasswordWhoseHashIsConfigured()
         Assert.False(_service.checkUtilizadorInovar("INOVAR", "INOVAR"))
+        Assert.False(_service.checkUtilizadorInovar("ana", "apoio-2026"))
+        Assert.True(_service.checkUtilizadorInovar("inovar", "apoio-2026"))
     End Sub
 
     <Fact>
@@ -123,7 +128,11 @@ Public Class UtilizadoresTests
         Assert.Equal("2#", importacao.ImportDocentesAlunosParaProfissional("500000000"))
         Dim users = Rows("Recorrente", "SELECT P.Nome, P.Telefone, P.CreatedBy, U.NomeUtilizador, U.Login, U.Password, U.Email, E.FK_Perfil FROM P_Professor P " &
                                        "JOIN RM_Utilizador U ON U.FK_Professor = P.PK_Professor JOIN RM_UtilizadorEmPerfil E ON E.FK_Utilizador = U.PK_Utilizador ORDER BY P.Nome")
-        Assert.Equal({"João Sá", "912000000", "INOVAR-TRUNCATURA", "João Sá", "CC2", "222222222", "no.email@nowhere.com", "2"}, users.Rows(0).ItemArray.Select(Function(v) CStr(v)))
+        Dim joao = users.Rows(0).ItemArray.Select(Function(v) CStr(v)).ToArray()
+        Assert.Equal({"João Sá", "912000000", "INOVAR-TRUNCATURA", "João Sá", "CC2", "no.email@nowhere.com", "2"}, joao.Where(Function(v, i) i <> 5))
+        ' A teacher without an account gets a random password, not the tax number.
+        Assert.Equal(10, joao(5).Length)
+        Assert.NotEqual("222222222", joao(5))
         Assert.Equal({"Maria Lopes", "", "INOVAR-TRUNCATURA", "Maria Lopes", "mlopes", "pw1", "maria@escola.pt", "2"}, users.Rows(1).ItemArray.Select(Function(v) CStr(v)))
 
         Assert.Equal("0#", importacao.ImportDocentesAlunosParaProfissional("500000000"))
