@@ -151,7 +151,8 @@ Partial Public Class ImpressoesServicesNew
                 End If
 
             End If
-            Dim tempoAtual As Integer = tempoCache(CInt(dr("Pk_AnoLectivoTempoLectivo")))
+            ' A slot with no Tempo is not cached and reads as 0, so no absence matches it.
+            Dim tempoAtual As Integer = If(tempoCache.ContainsKey(idTempoAtual), tempoCache(idTempoAtual), 0)
             ' Ir ao sumario correspondente ao tempo e obter aluno faltas
             For Each dr2 As DataRow In faltasDT.Tables(0).Select("FK_OfertaTurno = " & CInt(dr("FK_OfertaTurno")) & " AND Tempo = " & tempoAtual & "")
                 'Se faltou, comparar datas com o ProfessorSumario

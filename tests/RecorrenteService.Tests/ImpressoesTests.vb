@@ -146,6 +146,11 @@ Public Class ImpressoesTests
         Next
         Assert.Equal({"2", "1"}, Coluna(porDocente, "Tempo"))
         Assert.Equal({"2", "1"}, Coluna(porDisciplina, "NumTempo"))
+
+        ' A lesson in a period with no number is still listed.
+        Insert("Recorrente", "M_ProfessorSumario", "FK_Turma", _turma, "FK_Disciplina", _por, "FK_OfertaTurno", _tPor, "FK_Professor", _maria, "FK_TempoLectivo",
+               Insert("Recorrente", "C_AnoLectivoTempoLectivo", "FK_AnoLectivo", 1), "NumeroSumario", 1, "DataSumario", New Date(2026, 2, 2), "DescricaoSumario", "Poesia")
+        Assert.Equal({"Limites", "Funções", "Poesia"}, Coluna(_service.ImprimirSumariosDocente(_turma, New Date(2026, 2, 1), New Date(2026, 2, 28), 0, False), "TextoSumario"))
     End Sub
 
     <Fact>
