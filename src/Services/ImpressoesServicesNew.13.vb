@@ -181,6 +181,8 @@ Partial Public Class ImpressoesServicesNew
             For Each a In ids
                 dicAlunos.Remove(a)
             Next
+            ' A room left with no students is skipped: its IN list below would be empty.
+            If alunos.Count = 0 Then Continue For
 
             ' Restricted to this room's students, to read their class and enrolment status for the
             ' selected subject.
@@ -230,8 +232,7 @@ Partial Public Class ImpressoesServicesNew
 
             dt.AcceptChanges()
 
-            ' Rooms left with no students once everyone is placed produce empty tables, and those
-            ' are not returned.
+            ' Empty tables are not returned.
             If dt.Rows.Count <> 0 Then
                 datas.Add(dt)
             End If
