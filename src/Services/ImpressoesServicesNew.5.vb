@@ -320,13 +320,13 @@ Namespace Services
 
             retorno.AcceptChanges()
 
-            ' Sorting by Nome uses the reduced name when nomeReduzido is set. Any other choice
-            ' sorts by class order number.
+            ' Sorting by Nome uses the reduced name when nomeReduzido is set. Otherwise
+            ' OrdemNumeroProcesso sorts by process number, and any other choice by class order number.
             If OrdemAlfabetica = True Then
                 Dim Filtrado = DataTables.Sort(retorno, "Nome", True).ToTable
                 Return Filtrado
             Else
-                Dim Filtrado = DataTables.Sort(retorno, "NumOrdem", True).ToTable
+                Dim Filtrado = DataTables.Sort(retorno, If(OrdemNumeroProcesso, "NumProcesso", "NumOrdem"), True).ToTable
                 Return Filtrado
             End If
 

@@ -242,6 +242,10 @@ Public Class ImpressoesTests
         Assert.Equal({"Ex", "M"}, Coluna(dt, "Disc2"))
         Assert.Equal({"101", "102"}, Coluna(dt, "NumProcesso"))
         Assert.Equal({"Ana Maria Sousa", "Rui Costa"}, Coluna(dt, "NomeCompleto"))
+
+        ' By process number when asked: Rui's now comes first.
+        Rows("Ident", "UPDATE I_IdentAluno SET NumeroProcesso = 100 WHERE PK_IdentAluno = " & _rui)
+        Assert.Equal({"100", "101"}, Coluna(_service.ImprimirRelacaodeTurma2(disciplinas, _turma, True, False, True, 1), "NumProcesso"))
     End Sub
 
     <Fact>
