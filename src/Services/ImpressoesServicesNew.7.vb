@@ -140,7 +140,7 @@ Partial Public Class ImpressoesServicesNew
                                                 p(HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina) = m1.Fk_GrupoOpcaoDisciplinar)
                     Dim txt As String = ""
                     For Each rw In RowsFF.OrderBy(Function(r) r(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo))
-                        txt = txt & rw.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo) & ""
+                        txt = txt & If(txt = "", "", ", ") & rw.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_Modulo)
                     Next
                     row.Add(txt)
                 Next

@@ -309,7 +309,7 @@ Public Class ImpressoesTests
 
         Assert.Equal({"MAT", "POR"}, pagina.Cabecalhos)
         Dim row = Assert.Single(pagina.Tabela.Rows.Cast(Of DataRow))
-        Assert.Equal({"101", "Ana Maria Sousa", "2", "13"}, {row("NumInterno"), row("Nome"), row("Disc1"), row("Disc2")})
+        Assert.Equal({"101", "Ana Maria Sousa", "2", "1, 3"}, {row("NumInterno"), row("Nome"), row("Disc1"), row("Disc2")})
         Assert.Empty(_service.DaListaAlunosPorRegime(3, 15, 2025)(0).Tabela.Rows)
     End Sub
 
