@@ -255,9 +255,9 @@ Public Class PautaR18Service
                 Dim textoDtSituacao As String = New UtilService().IfDefaultDataReturnVal(dataSituacaoLm, "")
                 Dim vDate As String = If(textoDtSituacao <> "", " - " & textoDtSituacao, "")
 
-                ' Only the first row of the enrolment supplies this date. It is used when no line
-                ' situation date was found.
-                Dim dataSit As String = DataRows.Try(matriculasRows.First, LinhaMatricula.Columns.DataSituacao, New Date(1900, 1, 1)).To_ddmmyyyy_ZeroPadded
+                ' The line situation's date, or, when none was found, the first row's date. The
+                ' cutoff below is checked against it.
+                Dim dataSit As String = If(textoDtSituacao <> "", dataSituacaoLm, DataRows.Try(matriculasRows.First, LinhaMatricula.Columns.DataSituacao, New Date(1900, 1, 1))).To_ddmmyyyy_ZeroPadded
                 Dim dataActividade As Date = Nothing
                 ' The cutoff for remarks is the start of the next period, or the end of period 3
                 ' for period 3. A status dated after the cutoff is not shown.

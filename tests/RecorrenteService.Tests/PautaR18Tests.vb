@@ -67,9 +67,13 @@ Public Class PautaR18Tests
         Disciplina(Aluno("Rui", 1, 902), 5, {0, 0, 0}, {12, 14, 0}, 3, #4/20/2026#)
         Disciplina(Aluno("Eva", 2, 903), 5, {0, 8, 0}, {0, 0, 0})
         Disciplina(Aluno("Zé", 3, 904), 5, {0, 8, 0}, {})
+        ' Ivo's first line has no date; his later transfer is dated after the cutoff.
+        Dim ivo = Aluno("Ivo", 4, 905)
+        Disciplina(ivo, 5, {0, 0, 0}, {12, 14, 0})
+        Disciplina(ivo, 6, {0, 0, 0}, {11, 0, 0}, 3, #4/20/2026#)
 
-        Assert.Equal({"1|Rui|--|--|TR|--|--|--||902|", "2|Eva|--|--|--|--|--|--||903|"}, Pauta(True))
-        Assert.Equal({"1|Rui|--|--|TR|--|--|--||902|", "2|Eva|--|--|8|--|--|--||903|", "3|Zé|--|--|--|--|--|--||904|"}, Pauta(True, negativas:=True))
+        Assert.Equal({"1|Rui|--|--|TR|--|--|--||902|", "2|Eva|--|--|--|--|--|--||903|", "4|Ivo|--|--|14|--|--|TR||905|"}, Pauta(True))
+        Assert.Equal({"1|Rui|--|--|TR|--|--|--||902|", "2|Eva|--|--|8|--|--|--||903|", "3|Zé|--|--|--|--|--|--||904|", "4|Ivo|--|--|14|--|--|TR||905|"}, Pauta(True, negativas:=True))
     End Sub
 
     <Fact>
