@@ -260,9 +260,9 @@ Partial Public Class ImpressoesServicesNew
                 sigla = nomeExtenso
             End If
 
-            ' The key joins the two ids as text: subject 12 in group 3 gives "123", and with no
-            ' group it gives "120".
-            listDisciplinas.Add(New DTODisciplinaParaImpressao(CStr(idDisc) & CStr(idGrupo), idDisc, idGrupo, 0, 0, sigla, 0))
+            ' The key joins the two ids as text: subject 12 in group 3 gives "12#3", and with no
+            ' group it gives "12#0".
+            listDisciplinas.Add(New DTODisciplinaParaImpressao(CStr(idDisc) & "#" & CStr(idGrupo), idDisc, idGrupo, 0, 0, sigla, 0))
 
         Next
 

@@ -127,7 +127,7 @@ Public Class ImpressoesAlunoTests
         Dim lista = _service.DaListaDisciplinasEmCursoNaoOficial()
         Assert.Equal({"Inglês", "PT"}, lista.Select(Function(d) d.Nome).OrderBy(Function(s) s))
         Dim dtoPt = lista.Single(Function(d) d.IDDisciplina = pt)
-        Assert.Equal(pt & "0", dtoPt.Chave)
+        Assert.Equal(pt & "#0", dtoPt.Chave)
         Assert.Contains("Português", _service.DaListaDisciplinasEmCursoNaoOficial(True).Select(Function(d) d.Nome))
     End Sub
     <Fact>
