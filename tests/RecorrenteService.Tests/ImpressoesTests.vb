@@ -146,6 +146,11 @@ Public Class ImpressoesTests
         Next
         Assert.Equal({"2", "1"}, Coluna(porDocente, "Tempo"))
         Assert.Equal({"2", "1"}, Coluna(porDisciplina, "NumTempo"))
+
+        ' A lesson in a period with no number is still listed.
+        Insert("Recorrente", "M_ProfessorSumario", "FK_Turma", _turma, "FK_Disciplina", _por, "FK_OfertaTurno", _tPor, "FK_Professor", _maria, "FK_TempoLectivo",
+               Insert("Recorrente", "C_AnoLectivoTempoLectivo", "FK_AnoLectivo", 1), "NumeroSumario", 1, "DataSumario", New Date(2026, 2, 2), "DescricaoSumario", "Poesia")
+        Assert.Equal({"Limites", "Funções", "Poesia"}, Coluna(_service.ImprimirSumariosDocente(_turma, New Date(2026, 2, 1), New Date(2026, 2, 28), 0, False), "TextoSumario"))
     End Sub
 
     <Fact>
@@ -237,6 +242,10 @@ Public Class ImpressoesTests
         Assert.Equal({"Ex", "M"}, Coluna(dt, "Disc2"))
         Assert.Equal({"101", "102"}, Coluna(dt, "NumProcesso"))
         Assert.Equal({"Ana Maria Sousa", "Rui Costa"}, Coluna(dt, "NomeCompleto"))
+
+        ' By process number when asked: Rui's now comes first.
+        Rows("Ident", "UPDATE I_IdentAluno SET NumeroProcesso = 100 WHERE PK_IdentAluno = " & _rui)
+        Assert.Equal({"100", "101"}, Coluna(_service.ImprimirRelacaodeTurma2(disciplinas, _turma, True, False, True, 1), "NumProcesso"))
     End Sub
 
     <Fact>
@@ -300,7 +309,7 @@ Public Class ImpressoesTests
 
         Assert.Equal({"MAT", "POR"}, pagina.Cabecalhos)
         Dim row = Assert.Single(pagina.Tabela.Rows.Cast(Of DataRow))
-        Assert.Equal({"101", "Ana Maria Sousa", "2", "13"}, {row("NumInterno"), row("Nome"), row("Disc1"), row("Disc2")})
+        Assert.Equal({"101", "Ana Maria Sousa", "2", "1, 3"}, {row("NumInterno"), row("Nome"), row("Disc1"), row("Disc2")})
         Assert.Empty(_service.DaListaAlunosPorRegime(3, 15, 2025)(0).Tabela.Rows)
     End Sub
 
