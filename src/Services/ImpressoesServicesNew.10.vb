@@ -132,8 +132,8 @@ Namespace Services
             Dim lAlincUtilizadas As New List(Of Alinea)
 
             For Each dr As DataRow In dtMat.Rows
-                Dim c As New co With {.fore = Me, .pfv = disc, .periodo = periodo}
-                c.Idaluno = dr(Matricula.Columns.Fk_Aluno)
+                Dim c As New FiltroLinha With {.disc = disc, .periodo = periodo}
+                c.idAluno = dr(Matricula.Columns.Fk_Aluno)
                 Dim idmat, numOrd As Integer
                 idmat = dr(Matricula.Columns.Pk_Matricula)
                 ' The class order number is cast directly, so it must not be null for any selected
@@ -145,29 +145,29 @@ Namespace Services
                 ' is absent.
                 Dim dataSit As Date = dr.Try(LinhaMatricula.Columns.DataSituacao, New DateTime(1900, 1, 1)).Date
 
-                c.idLm = dr(LinhaMatricula.Columns.Pk_LinhaMatricula)
+                c.idLinhaMatricula = dr(LinhaMatricula.Columns.Pk_LinhaMatricula)
 
                 '**************************
                 'Obtem dados do aluno
                 '**************************
-                Dim iAl As DALIDENT.IdentAluno = lIdNum.Find(AddressOf c.fiiAl)
+                Dim iAl As DALIDENT.IdentAluno = lIdNum.Find(AddressOf c.EncontraIdent)
 
                 '*****************************
                 'Obtem habilitacao do aluno
                 '*****************************
-                c.Fhgr = lHR.Find(AddressOf c.fiHgr)
+                c.hR = lHR.Find(AddressOf c.EncontraHabilitacao)
                 ' Students without a habilitação, or without one for this subject (below), are
                 ' left out of the list entirely.
-                If c.Fhgr Is Nothing Then Continue For
+                If c.hR Is Nothing Then Continue For
                 '*****************************
                 'Obtem disciplina da habilitacao
                 '*****************************
-                c.Fhgrd = lHRD.Find(AddressOf c.fiHgrd)
-                If c.Fhgrd Is Nothing Then Continue For
+                c.hRD = lHRD.Find(AddressOf c.EncontraHabilitacaoDisciplina)
+                If c.hRD Is Nothing Then Continue For
                 '***************************
                 'Obtem os modulos
                 '***************************
-                Dim ldmh As List(Of HabilitacoesRecorrenteDisciplinasModulo) = lHRDM.FindAll(AddressOf c.fiHgrdm)
+                Dim ldmh As List(Of HabilitacoesRecorrenteDisciplinasModulo) = lHRDM.FindAll(AddressOf c.EncontraModulos)
                 If ldmh Is Nothing Then Continue For
 
                 Dim nota As String = "0"
@@ -181,7 +181,7 @@ Namespace Services
                     ' With 3 modules there is one module per period, so modulo equals periodo
                     ' whatever the year.
                     Case ldmh.Count = 3
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.fLm)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModuloDoPeriodo)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         ' The fallback to a code applies only when the grade text is exactly "0",
                         ' which covers both a missing module line and a stored grade of zero. If
@@ -189,10 +189,10 @@ Namespace Services
                         ' Fk_Alinea must exist in lAlincs, because il.Sigla is read without a
                         ' check.
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc, .periodo = periodo}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fi).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fill)
+                            Dim r As New FiltroLinha.FiltroAlinea With {.periodo = periodo}
+                            r.idAlinea = ldmh.Find(AddressOf r.EncontraModulo).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 ' Codes are collected here for the legend. Duplicates are removed
                                 ' only when the legend is built.
                                 lAlincUtilizadas.Add(il)
@@ -201,8 +201,8 @@ Namespace Services
                         End If
                         ' The date and the situation come from the same module chosen for this
                         ' period, and must exist in ldmh.
-                        dataAval = ldmh.Find(AddressOf c.fD).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fs).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModuloDoPeriodo).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModuloDoPeriodo).Fk_Situacao
                         ' Situations 8 and 9 from the enrollment line are replaced by the module's
                         ' own situation. All other values are kept. The result is what the lSit
                         ' filter and the code overrides below test.
@@ -215,57 +215,57 @@ Namespace Services
                     ' 15 and 16 both map them to modules 4, 5 and 6. With 9 modules, year 16 maps
                     ' them to 7, 8 and 9 instead.
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm1)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo1)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim1).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm1)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo1).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM1).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM1).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo1).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo1).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 1
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm4)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo2)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim4).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm4)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo2).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM4).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM4).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo2).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo2).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 2
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm7)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo3)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim7).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm7)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo3).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM7).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM7).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo3).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo3).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
@@ -273,57 +273,57 @@ Namespace Services
                         modulo = 3
 
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm10)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim10).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm10)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM10).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM10).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo4).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 4
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm13)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim13).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm13)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM13).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM13).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo5).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 5
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm16)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim16).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm16)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM16).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM16).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo6).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
@@ -331,57 +331,57 @@ Namespace Services
                         modulo = 6
 
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm19)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim19).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm19)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM19).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM19).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo4).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 4
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm22)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim22).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm22)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM22).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM22).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo5).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 5
                     Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flm25)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.fim25).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillm25)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fM25).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fM25).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo6).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
@@ -391,57 +391,57 @@ Namespace Services
                     ' With 9 modules, year 14 gives modules 1 to 3, year 15 gives 4 to 6 and year
                     ' 16 gives 7 to 9. For example, year 15 and period 2 give modulo 5.
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna2)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo1)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm1).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm1)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo1).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM1).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM1).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo1).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo1).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 1
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna5)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo2)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm4).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm4)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo2).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM4).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM4).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo2).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo2).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 2
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna8)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo3)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm7).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm7)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo3).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM7).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM7).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo3).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo3).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
@@ -449,57 +449,57 @@ Namespace Services
                         modulo = 3
 
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna11)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm10).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm10)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM10).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM10).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo4).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo4).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 4
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna14)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm13).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm13)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM13).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM13).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo5).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo5).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 5
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna17)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm16).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm16)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM16).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM16).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo6).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo6).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
@@ -507,57 +507,57 @@ Namespace Services
                         modulo = 6
 
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 1)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna20)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo7)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm19).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm19)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo7).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM19).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM19).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo7).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo7).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 7
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 2)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna23)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo8)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm22).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm22)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo8).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM22).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM22).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo8).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo8).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
                         End Select
                         modulo = 8
                     Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 3)
-                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.flna26)
+                        Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo9)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
-                            Dim m1 As New co.M1 With {.pfv = disc}
-                            m1.IdAl = ldmh.Find(AddressOf m1.finm25).Fk_Alinea
-                            If Not m1.IdAl = 0 Then
-                                Dim il As Alinea = lAlincs.Find(AddressOf m1.fillnm25)
+                            Dim r As New FiltroLinha.FiltroAlinea
+                            r.idAlinea = ldmh.Find(AddressOf c.EncontraModulo9).Fk_Alinea
+                            If Not r.idAlinea = 0 Then
+                                Dim il As Alinea = lAlincs.Find(AddressOf r.EncontraAlinea)
                                 lAlincUtilizadas.Add(il)
                                 nota = il.Sigla
                             End If
                         End If
-                        dataAval = ldmh.Find(AddressOf c.fnM25).DataNota
-                        Dim sitMod As Integer = ldmh.Find(AddressOf c.fnM25).Fk_Situacao
+                        dataAval = ldmh.Find(AddressOf c.EncontraModulo9).DataNota
+                        Dim sitMod As Integer = ldmh.Find(AddressOf c.EncontraModulo9).Fk_Situacao
                         Select Case sit
                             Case 8, 9
                                 sit = sitMod
