@@ -35,7 +35,7 @@ Public Class AuxilioTests
     End Function
 
     <Fact>
-    Public Sub J50_PicksAndMovesEnrolmentsAndSummariesToAnotherClass()
+    Public Sub PicksAndMovesEnrolmentsAndSummariesToAnotherClass()
         Dim de = Turma("A", 2025, 14), para = Turma("B", 2025, 15)
         Turma("C", 2024, 16)
         Dim port = Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Português"), "FK_GrupoOpcaoDisciplinar", 0)
@@ -64,7 +64,7 @@ Public Class AuxilioTests
     End Sub
 
     <Fact>
-    Public Sub J27_CreatesRecordsForTheYearsStudentsWhoLackOne()
+    Public Sub CreatesRecordsForTheYearsStudentsWhoLackOne()
         Catalogo.Modulos()
         Dim curso = Catalogo.Curso("Informática", 7, True)
         Dim port = Catalogo.Disciplina(curso, "Português", 1, 1, 14)
@@ -89,7 +89,7 @@ Public Class AuxilioTests
     End Sub
 
     <Fact>
-    Public Sub J27_AStudentWithARecordOfAnotherCourseGetsTheLinesInHisNewRecord()
+    Public Sub AStudentWithARecordOfAnotherCourseGetsTheLinesInHisNewRecord()
         Catalogo.Modulos()
         Dim curso = Catalogo.Curso("Informática", 7, True)
         Dim antigo = Catalogo.Curso("Electrónica", 8, True)
@@ -103,7 +103,7 @@ Public Class AuxilioTests
     End Sub
 
     <Fact>
-    Public Sub J28_MergesTheCourse3RecordsOfClasses38To40IntoTheirCourse20Records()
+    Public Sub MergesTheCourse3RecordsOfClasses38To40IntoTheirCourse20Records()
         Matricula(5, 0, Turno(38, 1))
         Matricula(6, 0, Turno(41, 1))
         Dim principal = Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", 5, "FK_Curso", 20)

@@ -27,7 +27,7 @@ Public Class AvaliacaoTests
     End Function
 
     <Fact>
-    Public Sub J31_ModulesOfAShiftAreGradedAndTheSubjectsFinalGradeFollows()
+    Public Sub ModulesOfAShiftAreGradedAndTheSubjectsFinalGradeFollows()
         Turma()
         Assert.Equal({4, 5, 6}, _srv.DaModulosAvaliarNaTurmaDisciplina(_turma, _turno))
         Dim rui = Aluno("Rui", 1, {12, 13, 14, 0, 15, 16})
@@ -53,7 +53,7 @@ Public Class AvaliacaoTests
     End Sub
 
     <Fact>
-    Public Sub J31_AFailingOrLowerGradeOnlyReachesTheEnrolmentModule()
+    Public Sub AFailingOrLowerGradeOnlyReachesTheEnrolmentModule()
         Turma()
         Dim rui = Aluno("Rui", 1, {12, 12, 12, 15, 13, 12})
         Dim ana = Aluno("Ana", 2, {10, 10, 10, 11, 11, 11})
@@ -70,7 +70,7 @@ Public Class AvaliacaoTests
     End Sub
 
     <Fact>
-    Public Sub J31_AGlobalClassGradesTheModulesOfEveryYearAndAShiftWithoutCurriculumGivesNothing()
+    Public Sub AGlobalClassGradesTheModulesOfEveryYearAndAShiftWithoutCurriculumGivesNothing()
         Turma(anual:=True)
         Assert.Equal({1, 2, 3, 4, 5, 6, 4, 5, 6}, _srv.DaModulosAvaliarNaTurmaDisciplina(_turma, _turno))
         Assert.Null(_srv.DaRegistoParaAvaliacao(Insert("Recorrente", "M_OfertaTurno", "FK_OfertaCurricular", 999), 4))

@@ -2,7 +2,7 @@ Public Class ConfigHabilitacaoTests
     Inherits DbTest
 
     <Fact>
-    Public Sub J16_SubjectsOfACourseCurriculumAndOfAHabilitation()
+    Public Sub SubjectsOfACourseCurriculumAndOfAHabilitation()
         Dim port = Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Português")
         Dim mat = Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Matemática")
         Dim linha = Insert("Recorrente", "C_MatrizCurricular", "FK_Curso", 5, "FK_Disciplina", port, "FK_ComponenteFormacao", 2)

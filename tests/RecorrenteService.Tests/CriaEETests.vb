@@ -21,7 +21,7 @@ Public Class CriaEETests
     End Function
 
     <Fact>
-    Public Sub J17_GuardianComesFromTheFatherTheMotherOrTheStudentAndIsLinkedToTheEnrolment()
+    Public Sub GuardianComesFromTheFatherTheMotherOrTheStudentAndIsLinkedToTheEnrolment()
         Dim freguesia = Insert("Estatistica", "Freguesias_MISI", "CodFreg", "110608")
         Dim concelho = Insert("Estatistica", "Concelhos_MISI", "CodConc", "1106")
         Dim distrito = Insert("Estatistica", "Distritos_MISI", "CodDist", "11")
@@ -50,7 +50,7 @@ Public Class CriaEETests
     End Sub
 
     <Fact>
-    Public Sub J17_OnlyTheYearsEnrolmentsWithoutGuardianGetOneEach()
+    Public Sub OnlyTheYearsEnrolmentsWithoutGuardianGetOneEach()
         Dim aluno = Insert("Ident", "I_IdentAluno", "Nome", "Zé", "MAE", "Maria D'Ávila", "ID_Freguesia_Residencia", 999)
         Dim semEE = Matricula(aluno, 2025, 0, linhas:=2)
         Dim comEE = Matricula(aluno, 2025, 55)

@@ -24,7 +24,7 @@ Public Class CursoRecorrenteTests
     End Function
 
     <Fact>
-    Public Sub J29_EnrolmentMenuPlacesTheRecordsModulesInTheYearSlots()
+    Public Sub EnrolmentMenuPlacesTheRecordsModulesInTheYearSlots()
         Dim matricula = NovaMatricula()
         Insert("Recorrente", "C_SituacaoMatricula", "PK_SituacaoMatricula", 3, "Abreviatura", "TR")
         Dim port = _hab.ListaDisciplinasHabilitacao(0).ListaModulos
@@ -63,7 +63,7 @@ Public Class CursoRecorrenteTests
     End Sub
 
     <Fact>
-    Public Sub J30_SituationsChosenInTheMenuAreSavedForTheClassYear()
+    Public Sub SituationsChosenInTheMenuAreSavedForTheClassYear()
         Dim matricula = NovaMatricula()
         Dim srv As New CursoRecorrenteService(_oficial)
         Dim menu = srv.DaRegistosDaMatriculaHabilitacao(matricula)

@@ -67,7 +67,7 @@ Public Class HabilitacoesTests
     End Function
 
     <Fact>
-    Public Sub J21_RecordsOfAStudentOfficialCoursesAndSubjectsMissingFromARecord()
+    Public Sub RecordsOfAStudentOfficialCoursesAndSubjectsMissingFromARecord()
         Dim curso = Informatica()
         ' A catalogue module beyond 9, which no subject of up to three distributions takes.
         Insert("Recorrente", "C_ModuloCurricular", "PK_ModuloCurricular", 10, "Numero", 10, "Codigo", "M10", "Designacao", "Módulo 10")
@@ -92,7 +92,7 @@ Public Class HabilitacoesTests
     End Sub
 
     <Fact>
-    Public Sub J22_RecordsAndSubjectsAreCreatedWithThreeModulesPerDistribution()
+    Public Sub RecordsAndSubjectsAreCreatedWithThreeModulesPerDistribution()
         Dim curso = Informatica()
         Catalogo.Disciplina(curso, "Projecto", 0, 4)
         _srv.CriaCurriculoNasHabilitacoes(curso, 5)
@@ -122,7 +122,7 @@ Public Class HabilitacoesTests
     End Sub
 
     <Fact>
-    Public Sub J23_ModuleGradesFinalGradesAndRecordFieldsAreSaved()
+    Public Sub ModuleGradesFinalGradesAndRecordFieldsAreSaved()
         _srv.CriaCurriculoNasHabilitacoes(Informatica(), 5)
         Dim hab = _srv.DaListaHabilitacoesDoAluno(5)(0)
         Dim d = hab.ListaDisciplinasHabilitacao(0)
@@ -148,7 +148,7 @@ Public Class HabilitacoesTests
     End Sub
 
     <Fact>
-    Public Sub J24_ModuleSubjectAndRecordAreDeletedAndLogged()
+    Public Sub ModuleSubjectAndRecordAreDeletedAndLogged()
         _srv.CriaCurriculoNasHabilitacoes(Informatica(), 5)
         Dim hab = _srv.DaListaHabilitacoesDoAluno(5)(0)
         Dim idHab = hab.PK_HabilitacoesRecorrente
@@ -175,7 +175,7 @@ Public Class HabilitacoesTests
     End Sub
 
     <Fact>
-    Public Sub J25_SecondaryEquivalencesReturnNothing()
+    Public Sub SecondaryEquivalencesReturnNothing()
         Assert.Null(_srv.VerificaEquivalenciasDoProgramaDeAlunos(5))
         Insert("Ident", "I_HabilitacoesSecundarioNota", "FK_HabilitacoesSecundario", Insert("Ident", "I_HabilitacoesSecundario", "FK_Aluno", 5))
         Assert.Null(_srv.VerificaEquivalenciasDoProgramaDeAlunos(5))
@@ -211,7 +211,7 @@ Public Class HabilitacoesTests
     End Function
 
     <Fact>
-    Public Sub J26_OldEnrolmentGradesAreImportedOnceIntoRecordsOfTheOfficialCourse()
+    Public Sub OldEnrolmentGradesAreImportedOnceIntoRecordsOfTheOfficialCourse()
         Dim ofertas = Turma()
         Dim linhas = Matricula(5, ofertas)
         Habilitacao(linhas(0))
@@ -249,7 +249,7 @@ Public Class HabilitacoesTests
     End Sub
 
     <Fact>
-    Public Sub J26_TheTransferKeepsARecordWhenTheStudentHasOneInTheOfficialCourseOrThereIsNone()
+    Public Sub TheTransferKeepsARecordWhenTheStudentHasOneInTheOfficialCourseOrThereIsNone()
         Dim cursos = {Catalogo.Curso("Informática (antigo)", 7, False), Catalogo.Curso("Informática", 7, True), Catalogo.Curso("Electrónica", 9, False)}
         For Each i In {0, 1, 2, 0}
             Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", If(i = 0, 5, 6), "FK_Curso", cursos(i))

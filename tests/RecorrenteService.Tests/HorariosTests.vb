@@ -38,7 +38,7 @@ Public Class HorariosTests
     End Function
 
     <Fact>
-    Public Sub J51_LessonsOfAClassOnADay()
+    Public Sub LessonsOfAClassOnADay()
         NovaTurma()
         Dim prof = Insert("Ident", "D_Professor", "Nome", "Rui Lopes")
         Insert("Recorrente", "M_ProfessorTurno", "FK_OfertaTurno", _t1, "FK_Professor", prof, "Activo", True)
@@ -59,7 +59,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J51_LessonsWithoutTeacherOrPeriodTimesAndUnknownYearsGiveNothing()
+    Public Sub LessonsWithoutTeacherOrPeriodTimesAndUnknownYearsGiveNothing()
         NovaTurma()
         Insert("Recorrente", "M_ProfessorTurno", "FK_OfertaTurno", _tPor, "FK_Professor", 5, "Activo", True)
         Aula(_segunda, 1, _t1, _ocMat)
@@ -73,7 +73,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J52_SubjectChoicesAndWeeklyGrid()
+    Public Sub SubjectChoicesAndWeeklyGrid()
         NovaTurma()
         Oferta("Educação Física", "EF", 0)
         Dim escolhas = _service.DaListaDisciplinasPorTurmaParaHorario(_turma)
@@ -101,7 +101,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J52_TechnicalOptionSubjectsAreMarkedAndAYearWithoutPeriodsGivesFifteen()
+    Public Sub TechnicalOptionSubjectsAreMarkedAndAYearWithoutPeriodsGivesFifteen()
         _turma = Insert("Recorrente", "M_Turma", "AnoLectivo", 2030)
         Dim fis = Insert("Recorrente", "C_Disciplina", "NomeExtenso", "Física", "Sigla", "FIS")
         Dim matriz = Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", fis, "FK_ComponenteFormacao", 14, "FK_GrupoOpcaoDisciplinar", 2)
@@ -115,7 +115,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J53_CellsAreSavedOverwrittenAndDeletedByIdDayAndWeekday()
+    Public Sub CellsAreSavedOverwrittenAndDeletedByIdDayAndWeekday()
         NovaTurma()
         Dim celula As New DTOHorarioDatas With {.Data = _segunda}
         celula.DetalhesHorario.Add(New DTOHorarioDatasDetalhes(0, _t1, "MAT", 4, "S4", _ocMat))
@@ -140,7 +140,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J54_WeekIsCopiedToTheEndOfTermSkippingHolidaysAndSundays()
+    Public Sub WeekIsCopiedToTheEndOfTermSkippingHolidaysAndSundays()
         NovaTurma()
         Dim segunda As New Date(2026, 4, 20)
         Aula(segunda, 1, _tPor, _ocPor, 3)
@@ -156,7 +156,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J55_RoomsAreSavedListedUpdatedAndDeletedWhenUnused()
+    Public Sub RoomsAreSavedListedUpdatedAndDeletedWhenUnused()
         _service.GravaSalas(New List(Of DTOHorarioSala) From {New DTOHorarioSala(0, "LAB", "Laboratório"), New DTOHorarioSala(0, "GIN", "Ginásio")})
         Dim salas = _service.DaListaDeSalas()
         Assert.Equal({"GIN", "LAB"}, salas.Select(Function(s) s.Abreviatura))
@@ -174,7 +174,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J42_WeeklyTimetablePrintout()
+    Public Sub WeeklyTimetablePrintout()
         NovaTurma()
         Dim ano = CInt(Scalar("Recorrente", "SELECT PK_AnoLectivo FROM C_AnoLectivo"))
         Insert("Recorrente", "C_AnoLectivoTempoLectivo", "FK_AnoLectivo", ano, "Tempo", 3, "HoraInicio", "00:00", "HoraTermo", "00:00")
@@ -197,7 +197,7 @@ Public Class HorariosTests
     End Sub
 
     <Fact>
-    Public Sub J41_ModuleGradingSheetWithAbsencesUpToTheDate()
+    Public Sub ModuleGradingSheetWithAbsencesUpToTheDate()
         NovaTurma()
         Dim mat = CInt(Scalar("Recorrente", "SELECT PK_Disciplina FROM C_Disciplina WHERE Sigla = 'MAT'"))
         Dim dia As New Date(2026, 3, 10)

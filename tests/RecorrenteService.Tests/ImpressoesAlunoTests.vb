@@ -49,7 +49,7 @@ Public Class ImpressoesAlunoTests
     End Function
 
     <Fact>
-    Public Sub J11_PhotoTableHoldsTheStudentsImageOrNoRow()
+    Public Sub PhotoTableHoldsTheStudentsImageOrNoRow()
         Insert("Imagens", "I_Imagem", "FK_Aluno", 7, "Imagem", New Byte() {1, 2, 3})
         Dim foto = Assert.Single(_service.ImprimirFotoAluno(7).Rows.Cast(Of DataRow))
         Assert.Equal(New Byte() {1, 2, 3}, CType(foto("Foto"), Byte()))
@@ -60,7 +60,7 @@ Public Class ImpressoesAlunoTests
     ' group in the curriculum reads as group 0) and the unjustified (type 1) and justified (type 4) absence periods
     ' within the dates.
     <Fact>
-    Public Sub J43_InformationSheetShowsEachSubjectsGradesAndAbsences()
+    Public Sub InformationSheetShowsEachSubjectsGradesAndAbsences()
         Turma()
         Dim pt = Disciplina("Português")
         Dim ing = Disciplina("Inglês")
@@ -81,7 +81,7 @@ Public Class ImpressoesAlunoTests
     End Sub
 
     <Fact>
-    Public Sub J44_TermsSheetListsModulesWithOrWithoutEquivalence()
+    Public Sub TermsSheetListsModulesWithOrWithoutEquivalence()
         Dim pt = Disciplina("Português")
         Dim ing = Disciplina("Inglês")
         Dim rui = Aluno("Rui", 123)
@@ -96,14 +96,14 @@ Public Class ImpressoesAlunoTests
     End Sub
 
     <Fact>
-    Public Sub J45_BiographicalRecordRunsAndReturnsNothing()
+    Public Sub BiographicalRecordRunsAndReturnsNothing()
         Dim rui = Aluno("Rui", 123)
         Matricula(rui)
         Assert.Null(_service.ImprimeRegistoBiograficoAluno(rui))
     End Sub
 
     <Fact>
-    Public Sub J49_EnrolmentDeclarationListsSubjectsOfActiveLines()
+    Public Sub EnrolmentDeclarationListsSubjectsOfActiveLines()
         Turma()
         Dim mat = Matricula(Aluno("Rui", 123))
         Linha(mat, Oferta(Disciplina("Português"), 1), 6)
@@ -114,7 +114,7 @@ Public Class ImpressoesAlunoTests
     End Sub
 
     <Fact>
-    Public Sub J39_SubjectsInUseInNonOfficialCourses()
+    Public Sub SubjectsInUseInNonOfficialCourses()
         Turma()
         Dim mat = Matricula(Aluno("Rui", 123))
         Dim pt = Disciplina("Português", "PT")
@@ -131,7 +131,7 @@ Public Class ImpressoesAlunoTests
         Assert.Contains("Português", _service.DaListaDisciplinasEmCursoNaoOficial(True).Select(Function(d) d.Nome))
     End Sub
     <Fact>
-    Public Sub J46_MinuteGivesItsAgendaOrItsAttendeesWithTheDeliberations()
+    Public Sub MinuteGivesItsAgendaOrItsAttendeesWithTheDeliberations()
         Turma()
         Dim ana = Insert("Ident", "D_Professor", "Nome", "Ana")
         Dim rui = Insert("Ident", "D_Professor", "Nome", "Rui")
@@ -155,7 +155,7 @@ Public Class ImpressoesAlunoTests
     ' A course-direction minute lists each teacher once, under the first subject they teach actively in any class
     ' of the course that year: an inactive (replaced) assignment met earlier must not hide them.
     <Fact>
-    Public Sub J46_CourseMinuteListsTeachersOnceUnderTheirFirstActiveSubject()
+    Public Sub CourseMinuteListsTeachersOnceUnderTheirFirstActiveSubject()
         Turma()
         Dim pt = Disciplina("Português")
         Dim ana = Insert("Ident", "D_Professor", "Nome", "Ana")
@@ -180,7 +180,7 @@ Public Class ImpressoesAlunoTests
 
     ' Listed by name; a module situation set for the period (module 2 of 3 in period 2) replaces the line's status.
     <Fact>
-    Public Sub J47_StudentsOfTheYearWithClassAndStatusByName()
+    Public Sub StudentsOfTheYearWithClassAndStatusByName()
         Situacoes()
         Turma()
         Dim pt = Disciplina("Português")
@@ -222,7 +222,7 @@ Public Class ImpressoesAlunoTests
     End Function
 
     <Fact>
-    Public Sub J48_RecoveryExamListsRoomsGradeSheetResultsAndOralList()
+    Public Sub RecoveryExamListsRoomsGradeSheetResultsAndOralList()
         Dim exame = ExamePortugues()
         For Each sala In {"Sala 1", "Sala 2", "Sala 3"}
             Insert("Recorrente", "M_SalaNoExame", "FK_ExameRecuperacao", exame, "FK_SalaParaExame", Insert("Recorrente", "C_SalaParaExame", "Designacao", sala), "Lutacao", 2)
@@ -243,7 +243,7 @@ Public Class ImpressoesAlunoTests
     ' A name suffix picks the option group's exam (" (Esp. 12)" = 43; no suffix = 0); the regime filter keeps P or NP
     ' rows; a final grade of 9.5 passes; a missed oral marks the oral "F" and, without sitFaltou, fails.
     <Fact>
-    Public Sub J48_SuffixPicksTheGroupsExamAndRegimeFiltersTheResults()
+    Public Sub SuffixPicksTheGroupsExamAndRegimeFiltersTheResults()
         Situacoes()
         Turma()
         Dim mat = Disciplina("Matemática")

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Report data, part 1 (J34-J40). Every test starts on one class "A" of year 10 (Fk_Ano 14), school year 2025: Matemática
+''' Report data: absences, summaries, behaviour, class lists, pickers. Every test starts on one class "A" of year 10 (Fk_Ano 14), school year 2025: Matemática
 ''' in two shifts (T1 taught by Maria, T2 by João) and Português in one shift (Maria). Ana (process 101, order 1) is in
 ''' T1 and Português, Rui (102, order 2) in T2 and Português.
 ''' </summary>
@@ -51,7 +51,7 @@ Public Class ImpressoesTests
 
     ' One absence of type tipo (1 = I, 4 = J) in each of the given periods of the day.
     <Fact>
-    Public Sub J34_AbsenceNoticeGivesOneRowPerSubjectWithTotalsAndDates()
+    Public Sub AbsenceNoticeGivesOneRowPerSubjectWithTotalsAndDates()
         Falta(_anaMat, New Date(2026, 2, 13), 1, 1, 2)
         Falta(_anaMat, New Date(2026, 2, 20), 4, 3)
         Falta(_anaPor, New Date(2026, 2, 28), 1, 4)
@@ -68,7 +68,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J35_MonthMapCountsUnjustifiedPeriodsPerDay()
+    Public Sub MonthMapCountsUnjustifiedPeriodsPerDay()
         Falta(_anaMat, New Date(2026, 2, 3), 1, 1, 2)
         Falta(_anaPor, New Date(2026, 2, 3), 4, 3)
         Falta(_ruiMat, New Date(2026, 2, 13), 1, 1)
@@ -86,7 +86,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J35_ClassMapCountsAbsencesPerSubjectAndType()
+    Public Sub ClassMapCountsAbsencesPerSubjectAndType()
         Falta(_anaMat, New Date(2026, 2, 13), 1, 1, 2)
         Falta(_anaMat, New Date(2026, 2, 16), 4, 1)
         Falta(_anaPor, New Date(2026, 1, 10), 1, 1)
@@ -105,7 +105,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J35_ClassMapKeepsAStudentWhoseAbsencesAllFallOutsideTheRange()
+    Public Sub ClassMapKeepsAStudentWhoseAbsencesAllFallOutsideTheRange()
         Falta(_ruiMat, New Date(2026, 1, 13), 1, 1)
         Falta(_ruiPor, New Date(2026, 1, 14), 4, 2)
         Dim disciplinas = New List(Of DTODisciplinasDaTurma) From {New DTODisciplinasDaTurma(_ocMat, _mat, 0, "MAT", 0, 0, 0, _matrizMat, 1, "", 0)}
@@ -131,7 +131,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J36_SummariesListTheLessonsWithTheAbsentStudents()
+    Public Sub SummariesListTheLessonsWithTheAbsentStudents()
         Sumarios()
 
         Dim porDocente = _service.ImprimirSumariosDocente(_turma, New Date(2026, 2, 1), New Date(2026, 2, 28), 0, False)
@@ -154,7 +154,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J36_FiltersByTeacherOrSubjectAndDateRange()
+    Public Sub FiltersByTeacherOrSubjectAndDateRange()
         Sumarios()
         Dim fev = {New Date(2026, 2, 1), New Date(2026, 2, 28)}
 
@@ -169,7 +169,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J37_BehaviourNotesByEnrolmentAndByTeacher()
+    Public Sub BehaviourNotesByEnrolmentAndByTeacher()
         Insert("Recorrente", "M_MatriculaComportamentoAluno", "FK_Matricula", _mAna, "FK_Turma", _turma, "FK_Disciplina", _mat,
                "FK_Professor", _maria, "Data", New Date(2026, 2, 10), "Comportamento", "Conversa")
 
@@ -192,7 +192,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J38_PhotoMapPutsSixStudentsARow()
+    Public Sub PhotoMapPutsSixStudentsARow()
         Insert("Imagens", "I_Imagem", "FK_Aluno", _ana, "Imagem", New Byte() {1, 2, 3})
 
         Dim dt = _service.ImprimirMapa039(_turma, True, False)
@@ -205,7 +205,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J38_TeachersStudentsOfASubjectAndShift()
+    Public Sub TeachersStudentsOfASubjectAndShift()
         Dim maria = _service.ImprimirMapa065(_turma, _maria, _mat, 0, 1)
         Dim joao = _service.ImprimirMapa065(_turma, _joao, _mat, _t2, 1)
 
@@ -217,7 +217,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J38_ClassRelationShowsEachSubjectsSituation()
+    Public Sub ClassRelationShowsEachSubjectsSituation()
         ' Ana's Português line is closed as approved (6); her record's module for period 1 is excluded (7).
         Rows("Recorrente", "UPDATE M_LinhaMatricula SET FK_SituacaoMatricula = 6 WHERE PK_LinhaMatricula = " & _anaPor)
         Dim hab = Insert("Recorrente", "M_HabilitacoesRecorrente", "FK_Aluno", _ana)
@@ -249,7 +249,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J38_StudentsOfTheSchoolYearWithAgeAndClass()
+    Public Sub StudentsOfTheSchoolYearWithAgeAndClass()
         Dim dt = _service.DaListaAlunosAnoLectivoComTurma(2025, True)
 
         Assert.Equal({"101", "102"}, Coluna(dt, "Processo"))
@@ -260,7 +260,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J39_PickersListSubjectsModulesAndGradingDates()
+    Public Sub PickersListSubjectsModulesAndGradingDates()
         Dim turma = _service.DaListaDisciplinasEmUsoTurma(_turma)
         Assert.Equal({"MAT", "POR"}, turma.Select(Function(d) d.Nome))
         Assert.Equal({_ocMat, _ocPor}, turma.Select(Function(d) d.PK_OfertaCurricular))
@@ -300,7 +300,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J40_StudentsWithModulesPendingInASituation()
+    Public Sub StudentsWithModulesPendingInASituation()
         Modulos(_ana, _por, 3, 8.0, 3, 1, Nothing, 3, 2, 15.0, 3)
         Modulos(_ana, _mat, 2, 0.0, 3, 1, 9.0, 1)
         Modulos(_rui, _por, 1, 12.0, 3)
@@ -314,7 +314,7 @@ Public Class ImpressoesTests
     End Sub
 
     <Fact>
-    Public Sub J40_PagesHoldAtMost23Subjects()
+    Public Sub PagesHoldAtMost23Subjects()
         For i = 1 To 24
             Dim disciplina = Insert("Recorrente", "C_Disciplina", "NomeExtenso", "D" & i, "Sigla", "S" & i)
             Insert("Recorrente", "C_MatrizCurricular", "FK_Disciplina", disciplina, "FK_GrupoOpcaoDisciplinar", 0)

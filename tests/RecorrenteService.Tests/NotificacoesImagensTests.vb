@@ -21,7 +21,7 @@ Public Class NotificacoesImagensTests
     End Function
 
     <Fact>
-    Public Sub J08_MessagesAreSentListedPerSenderAndDayAndDeletedWithALog()
+    Public Sub MessagesAreSentListedPerSenderAndDayAndDeletedWithALog()
         Dim ids = _notificacoes.GravaNotificacoes(New Dictionary(Of String, String) From {{"0#20", "222"}, {"7#30", "333"}}, "Reunião", "Às 15h", 4, 10, "111")
         _imagens.GravaDocumentosNotificacoes(ids(0), "ordem.pdf", {1, 2})
         Insert("Ident", "D_NotificacaoProfessor", "FK_ProfessorAlunos", 0, "FK_ProfessorProfissional", 11, "FK_ProfessorDestinatarioAlunos", 0, "FK_ProfessorDestinatarioProfissional", 20, "Data", Date.Today.AddDays(-1), "Assunto", "Ontem", "Apagado", 0, "ApagadoDestinatario", 0)
@@ -45,7 +45,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J08_SenderDeletesOnlyOnItsSideAndTeachersOfTheStudentsDatabaseGroupByTheirKey()
+    Public Sub SenderDeletesOnlyOnItsSideAndTeachersOfTheStudentsDatabaseGroupByTheirKey()
         Dim ids = _notificacoes.GravaNotificacoes(New Dictionary(Of String, String) From {{"5#0", "555"}}, "A", "B", 4, 10, "111")
         _notificacoes.GravaNotificacoes(New Dictionary(Of String, String) From {{"0#10", "111"}}, "C", "D", 5, 0, "555")
         _notificacoes.GravaNotificacoes(New Dictionary(Of String, String) From {{"0#10", "111"}}, "E", "F", 6, 0, "666")
@@ -63,7 +63,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J09_AttachmentsOfAMessageAreSavedAndListed()
+    Public Sub AttachmentsOfAMessageAreSavedAndListed()
         _imagens.GravaDocumentosNotificacoes(8, "a.pdf", {1, 2, 3})
         _imagens.GravaDocumentosNotificacoes(8, "b.doc", {4})
         _imagens.GravaDocumentosNotificacoes(9, "c.txt", {5})
@@ -74,7 +74,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J10_RecipientsAreTheNamedTeachersOncePerTaxNumber()
+    Public Sub RecipientsAreTheNamedTeachersOncePerTaxNumber()
         Dim ana = Insert("Ident", "D_Professor", "Nome", "Ana", "NumeroContribuinte", "111")
         Insert("Ident", "D_Professor", "Nome", "Ana (2)", "NumeroContribuinte", "111")
         Dim rui = Insert("Ident", "D_Professor", "Nome", "Rui", "NumeroContribuinte", "222")
@@ -89,7 +89,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J10_WithoutTheTeachersTableTheStudentsDatabaseIsNotInUse()
+    Public Sub WithoutTheTeachersTableTheStudentsDatabaseIsNotInUse()
         DbBridge.Execute(Connection("Ident"), "RENAME TABLE D_Professor TO D_Professor_fora")
         Try
             Assert.False(_notificacoes.VerificaSeUsaInovarAlunos())
@@ -99,7 +99,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J11_StudentPhotoReadsBackByteForByteAndIsReplacedUnderItsKey()
+    Public Sub StudentPhotoReadsBackByteForByteAndIsReplacedUnderItsKey()
         Dim foto = Enumerable.Range(0, 70000).Select(Function(i) CByte(i Mod 256)).ToArray()
         Dim id = _imagens.GravaFotoAluno(0, 42, foto)
         Assert.Equal(foto, Conteudo(_imagens.DaFotoAluno(42)))
@@ -111,7 +111,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J12_DocumentsOfALessonSummaryAreSavedListedReadRenamedAndDeleted()
+    Public Sub DocumentsOfALessonSummaryAreSavedListedReadRenamedAndDeleted()
         Dim b = _imagens.GravaDocumentoSumario(0, 7, "b.pdf", "Ficha", {1, 2})
         Dim a = _imagens.GravaDocumentoSumario(0, 7, "a.pdf", "Guião", {3})
         _imagens.GravaDocumentoSumario(0, 8, "c.pdf", "Outro", {4})
@@ -132,7 +132,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J13_ReportLogosAsImagesBytesAndReaders()
+    Public Sub ReportLogosAsImagesBytesAndReaders()
         Dim escola = Png(5), me_ = Png(6), mt = Png(7), fse = Png(8)
         Insert("Imagens", "C_LogotiposRelatoriosRecorrente", "FK_Escola", 3, "LogotipoEscola", escola, "LogotipoMinisterio", me_, "LogotipoMinisterioTrabalho", mt, "LogotipoFundoSocialEuropeu", fse, "LogotipoEscolaDireita", False)
 
@@ -149,7 +149,7 @@ Public Class NotificacoesImagensTests
     End Sub
 
     <Fact>
-    Public Sub J13_MissingLogosAreNothingAndTheSchoolLogoGoesRightByDefault()
+    Public Sub MissingLogosAreNothingAndTheSchoolLogoGoesRightByDefault()
         Insert("Imagens", "C_LogotiposRelatoriosRecorrente", "FK_Escola", 3, "LogotipoEscola", Png(5))
 
         Dim imagens = _imagens.DaLogotiposRelatorios(3)

@@ -41,7 +41,7 @@ Public Class PautaPeriodoTests
     End Function
 
     <Fact>
-    Public Sub J33_PeriodSheetShowsGradeOrAlineaAbsencesAndLegend()
+    Public Sub PeriodSheetShowsGradeOrAlineaAbsencesAndLegend()
         Turma(14)
         Dim nc = Insert("Recorrente", "C_Alineas", "Sigla", "NC", "Descricao", "Não compareceu")
         Dim rui = Aluno("Rui", 1, {12, 14.5, 0})
@@ -67,7 +67,7 @@ Public Class PautaPeriodoTests
     End Sub
 
     <Fact>
-    Public Sub J33_SheetWithNegativesShowsTheEnrolmentModuleGrade()
+    Public Sub SheetWithNegativesShowsTheEnrolmentModuleGrade()
         Turma(14)
         Dim nc = Insert("Recorrente", "C_Alineas", "Sigla", "NC", "Descricao", "Não compareceu")
         Dim rui = Aluno("Rui", 1, {12, 0, 0})
@@ -91,7 +91,7 @@ Public Class PautaPeriodoTests
     <InlineData(6, 16, 1, 4)>
     <InlineData(9, 15, 2, 5)>
     <InlineData(9, 16, 3, 9)>
-    Public Sub J33_ModuleOfThePeriodFollowsModuleCountYearAndPeriod(modulos As Integer, fkAno As Integer, periodo As Integer, esperado As Integer)
+    Public Sub ModuleOfThePeriodFollowsModuleCountYearAndPeriod(modulos As Integer, fkAno As Integer, periodo As Integer, esperado As Integer)
         Turma(fkAno)
         Dim linha = Aluno("Rui", 1, Enumerable.Range(11, modulos).Select(Function(n) CDbl(n)).ToArray())
         For m = 1 To modulos
@@ -107,7 +107,7 @@ Public Class PautaPeriodoTests
     End Sub
 
     <Fact>
-    Public Sub J33_SituationCodesAndFilters()
+    Public Sub SituationCodesAndFilters()
         Turma(15)
         Aluno("Ana", 1, {11, 12, 13}, situacao:=3, dataSituacao:=New Date(2026, 3, 1))
         Aluno("Bia", 2, {11, 12, 13}, situacao:=3, dataSituacao:=New Date(2026, 4, 1))

@@ -45,7 +45,7 @@ Public Class PautaR18Tests
     End Function
 
     <Fact>
-    Public Sub J32_ClassSheetShowsAbsencesGradesRemarksAndLegend()
+    Public Sub ClassSheetShowsAbsencesGradesRemarksAndLegend()
         Turma()
         Dim nc = Insert("Recorrente", "C_Alineas", "Sigla", "NC", "Descricao", "Não compareceu")
         Insert("Recorrente", "C_Alineas", "Sigla", "ZZ", "Descricao", "Não usada")
@@ -62,7 +62,7 @@ Public Class PautaR18Tests
     End Sub
 
     <Fact>
-    Public Sub J32_LineGradesOnlyWithNegativesAndLaterStatusesHaveNoRemark()
+    Public Sub LineGradesOnlyWithNegativesAndLaterStatusesHaveNoRemark()
         Turma()
         Disciplina(Aluno("Rui", 1, 902), 5, {0, 0, 0}, {12, 14, 0}, 3, #4/20/2026#)
         Disciplina(Aluno("Eva", 2, 903), 5, {0, 8, 0}, {0, 0, 0})
@@ -77,7 +77,7 @@ Public Class PautaR18Tests
     End Sub
 
     <Fact>
-    Public Sub J32_AClassWithNoEnrolmentsGivesAnEmptySheet()
+    Public Sub AClassWithNoEnrolmentsGivesAnEmptySheet()
         Turma()
         Assert.Empty(Pauta(True))
     End Sub

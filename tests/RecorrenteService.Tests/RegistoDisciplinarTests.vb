@@ -4,7 +4,7 @@ Public Class RegistoDisciplinarTests
     Private ReadOnly _service As New RegistoDisciplinarService()
 
     <Fact>
-    Public Sub J14_RecordsOfAStudentAreSavedListedReadAndDeleted()
+    Public Sub RecordsOfAStudentAreSavedListedReadAndDeleted()
         Dim motivo = Insert("Recorrente", "C_MotivoDisciplinar", "FK_Escola", 1, "Codigo", "M1", "Descricao", "Falta de respeito")
         Dim pena = Insert("Recorrente", "C_PenaDisciplinar", "FK_Escola", 1, "Codigo", "P1", "Descricao", "Repreensão")
 
@@ -35,7 +35,7 @@ Public Class RegistoDisciplinarTests
     End Sub
 
     <Fact>
-    Public Sub J14_UnknownRecordReadsAsTheGivenDefaults()
+    Public Sub UnknownRecordReadsAsTheGivenDefaults()
         Dim lido = _service.DaLinhaRegistoDisciplinarAluno(99, 7, 3, 9, 1)
         Assert.Equal(99, lido.PK_RegistoDisciplinar)
         Assert.Equal(Date.Now.Date, lido.DataOcorrencia)
@@ -43,7 +43,7 @@ Public Class RegistoDisciplinarTests
     End Sub
 
     <Fact>
-    Public Sub J15_ReasonsAndPenaltiesOfASchoolAreSavedListedAndDeletedWhenUnused()
+    Public Sub ReasonsAndPenaltiesOfASchoolAreSavedListedAndDeletedWhenUnused()
         _service.GravaMotivoDisciplinar(New List(Of DTOMotivoDisciplinar) From {New DTOMotivoDisciplinar(0, "M2", "Atraso"), New DTOMotivoDisciplinar(0, "M1", "Agressão")}, 4)
         _service.GravaPenaDisciplinar(New List(Of DTOPenaDisciplinar) From {New DTOPenaDisciplinar(0, "P1", "Suspensão")}, 4)
         Insert("Recorrente", "C_MotivoDisciplinar", "FK_Escola", 5, "Codigo", "X", "Descricao", "Outra escola")

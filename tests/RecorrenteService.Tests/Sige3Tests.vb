@@ -108,7 +108,7 @@ Public Class Sige3Tests
     End Function
 
     <Fact>
-    Public Sub J18_StudentsAndClassesAreSentWithGroupTierAndClass()
+    Public Sub StudentsAndClassesAreSentWithGroupTierAndClass()
         Dim o10, o11 As Integer
         Dim t10 = Turma("10A", 14, o10)
         Dim t11 = Turma("11B", 15, o11)
@@ -150,7 +150,7 @@ Public Class Sige3Tests
     End Sub
 
     <Fact>
-    Public Sub J19_EveryUserLeavesItsClassAndTheRunIsLogged()
+    Public Sub EveryUserLeavesItsClassAndTheRunIsLogged()
         Dim oferta As Integer
         Dim t = Turma("10A", 14, oferta)
         _service.CreateUser(_ws.Url, t, Aluno(oferta, "Rui", 101, "A"), 1, 2025, _escaloes, "admin", "10.0.0.1")
@@ -164,13 +164,13 @@ Public Class Sige3Tests
     End Sub
 
     <Fact>
-    Public Sub J20_ProbeIsTrueAgainstTheServiceAndFalseWhenNothingAnswers()
+    Public Sub ProbeIsTrueAgainstTheServiceAndFalseWhenNothingAnswers()
         Assert.True(_service.VerificaLigacaoWebServiceSigeOK(_ws.Url))
         Assert.False(_service.VerificaLigacaoWebServiceSigeOK(Sige3ServerFixture.UrlLivre()))
     End Sub
 
     <Fact>
-    Public Sub J18_TierLetterInAnyCaseUnknownTierIsNormalAndNoTierWhenNotExported()
+    Public Sub TierLetterInAnyCaseUnknownTierIsNormalAndNoTierWhenNotExported()
         Dim oferta As Integer
         Dim t = Turma("12C", 16, oferta)
         Aluno(oferta, "Rui", 101, "b")
@@ -192,7 +192,7 @@ Public Class Sige3Tests
     End Sub
 
     <Fact>
-    Public Sub J18_StudentOutsideTheClassOrClassWithoutStudentsSendsNoUser()
+    Public Sub StudentOutsideTheClassOrClassWithoutStudentsSendsNoUser()
         Dim o10, o11 As Integer
         Dim t10 = Turma("10A", 14, o10)
         Dim t11 = Turma("11B", 15, o11)
@@ -207,7 +207,7 @@ Public Class Sige3Tests
     End Sub
 
     <Fact>
-    Public Sub J19_WithoutTheServiceTheRunFailsAndLogsNothing()
+    Public Sub WithoutTheServiceTheRunFailsAndLogsNothing()
         Assert.ThrowsAny(Of Exception)(Function() _service.ColocaAlunosSemTurma(Sige3ServerFixture.UrlLivre(), 2024, "admin", "10.0.0.1"))
         Assert.Empty(Logs())
     End Sub

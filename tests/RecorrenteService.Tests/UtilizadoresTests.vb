@@ -8,7 +8,7 @@ Public Class UtilizadoresTests
     End Function
 
     <Fact>
-    Public Sub J01_UsersAreCreatedReadUpdatedListedByRoleAndDeleted()
+    Public Sub UsersAreCreatedReadUpdatedListedByRoleAndDeleted()
         Dim ana = InovarMembership.CreateUser("ana", "segredo", "ana@escola.pt")
         Dim rui = InovarMembership.CreateUser("rui", "outra", Nothing)
         Assert.Equal(Scalar("Utilizadores", "SELECT PK_Utilizador FROM Utilizador WHERE Login = 'ana'"), ana.ProviderUserKey)
@@ -30,7 +30,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J02_ALoginExistsOnlyWhenStored()
+    Public Sub ALoginExistsOnlyWhenStored()
         Insert("Utilizadores", "Utilizador", "Login", "123456789", "Password", "x")
         Dim docentes As New DocenteService()
         Assert.True(docentes.VerificaSeLoginExistente("123456789"))
@@ -38,7 +38,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J03_DisplayNamesOfUsersLinkedToTeachers()
+    Public Sub DisplayNamesOfUsersLinkedToTeachers()
         Dim prof = Insert("Ident", "D_Professor", "Nome", "Maria Lopes", "Apagado", 0)
         Insert("Ident", "D_LigacaoUtilizadorProfessor", "FK_Professor", prof, "FK_Utilizador", 7)
         Insert("Utilizadores", "NomesUtilizadores", "FK_Utilizador", 7, "Nome", "Maria")
@@ -53,7 +53,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J03_WithoutTeacherLinksNamesComeFromTheUsersDatabase()
+    Public Sub WithoutTeacherLinksNamesComeFromTheUsersDatabase()
         Insert("Utilizadores", "NomesUtilizadores", "FK_Utilizador", 8, "Nome", "Secretaria")
         Dim nomes = _service.GetListNomeUtilizador({8, 9}.ToList())
         Assert.Equal("Secretaria", Assert.Single(nomes).Value)
@@ -62,7 +62,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J04_OnlyUsersWithoutProfileNameOrTeacherAreDeleted()
+    Public Sub OnlyUsersWithoutProfileNameOrTeacherAreDeleted()
         Insert("Utilizadores", "Utilizador", "Login", "orfao")
         Dim comNome = Insert("Utilizadores", "Utilizador", "Login", "nome")
         Insert("Utilizadores", "NomesUtilizadores", "FK_Utilizador", comNome, "Nome", "Ana")
@@ -76,7 +76,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J04_WithNoOrphanLeftNothingIsDeleted()
+    Public Sub WithNoOrphanLeftNothingIsDeleted()
         Dim docente = Insert("Utilizadores", "Utilizador", "Login", "docente")
         Insert("Ident", "D_LigacaoUtilizadorProfessor", "FK_Professor", 3, "FK_Utilizador", docente)
         _service.DeleteOrphanUsers("admin", "127.0.0.1")
@@ -84,7 +84,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J05_EntriesAndExitsAreLoggedAndListed()
+    Public Sub EntriesAndExitsAreLoggedAndListed()
         Insert("Recorrente", "RM_Utilizador", "PK_Utilizador", 5, "NomeUtilizador", "Ana", "Login", "ana")
         Insert("Recorrente", "RM_Utilizador", "PK_Utilizador", 6, "NomeUtilizador", "Rui", "Login", "rui")
         Dim prof = Insert("Ident", "D_Professor", "Nome", "Ana Reis")
@@ -111,14 +111,14 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J06_TheSupportLoginPassesOnlyWithThePasswordWhoseHashIsConfigured()
+    Public Sub TheSupportLoginPassesOnlyWithThePasswordWhoseHashIsConfigured()
         Assert.False(_service.checkUtilizadorInovar("INOVAR", "INOVAR"))
         Assert.False(_service.checkUtilizadorInovar("ana", "apoio-2026"))
         Assert.True(_service.checkUtilizadorInovar("inovar", "apoio-2026"))
     End Sub
 
     <Fact>
-    Public Sub J07_TeachersAreImportedOnceWithTheirLogins()
+    Public Sub TeachersAreImportedOnceWithTheirLogins()
         Dim util = Insert("Utilizadores", "Utilizador", "Login", "mlopes", "Password", "pw1", "Email", "outro@escola.pt")
         Dim maria = Insert("Ident", "D_Professor", "Nome", "Maria Lopes", "NomeReduzido", "Maria", "NumeroContribuinte", "111111111", "NumID", "CC1", "Email", "maria@escola.pt", "Apagado", 0)
         Insert("Ident", "D_LigacaoUtilizadorProfessor", "FK_Professor", maria, "FK_Utilizador", util)
@@ -140,7 +140,7 @@ Public Class UtilizadoresTests
     End Sub
 
     <Fact>
-    Public Sub J07_OnlyActiveTeachersWithANewNIFOrANewNameUnderTheSchoolNIFAreImported()
+    Public Sub OnlyActiveTeachersWithANewNIFOrANewNameUnderTheSchoolNIFAreImported()
         Insert("Ident", "D_Professor", "Nome", "Apagada", "NumeroContribuinte", "333333333", "Apagado", 1)
         Insert("Ident", "D_Professor", "Nome", "Sem NIF", "NumeroContribuinte", "", "Apagado", 0)
         Insert("Ident", "D_Professor", "Nome", "Rui Sá", "NumeroContribuinte", "444444444", "Apagado", 0)
