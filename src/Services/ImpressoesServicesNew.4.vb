@@ -91,11 +91,11 @@ Partial Public Class ImpressoesServicesNew
             ' Any FK_Ano other than 14, 15 or 16 leaves the class column empty, dropping the class
             ' name too. For example, FK_Ano 15 with NomeTurma "B" gives "2(11) B".
             Select Case CInt(rProfessor.Item("FK_Ano"))
-                Case 14
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                     desigTurma = "1(10) " & CStr(rProfessor.Item("NomeTurma"))
-                Case 15
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                     desigTurma = "2(11) " & CStr(rProfessor.Item("NomeTurma"))
-                Case 16
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                     desigTurma = "3(12) " & CStr(rProfessor.Item("NomeTurma"))
             End Select
             Dim idProf As Integer = DataRows.Try(rProfessor, "Fk_Professor", 0)

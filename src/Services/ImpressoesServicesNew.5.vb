@@ -74,7 +74,7 @@ Namespace Services
                         ' without absences. Only rows with TipoFalta 1 are summed; other types are
                         ' ignored.
                         For Each dr As DataRow In ds.Tables(0).Rows
-                            If CInt(dr("TipoFalta")) = 1 Then
+                            If CInt(dr("TipoFalta")) = OpcoesTipoFaltaEnum.Faltas_Injustificadas Then
                                 numFaltasInjustificadas += CInt(dr("Total"))
                             End If
                         Next
