@@ -24,7 +24,7 @@ Partial Public Class ImpressoesServicesNew
         dtSumarios.Columns.Add("FaltasAlunos", GetType(String))
 
         dtSumarios.AcceptChanges()
-        Dim dsSumarios As New DataSet
+        Dim dsSumarios As DataSet
 
         Dim Sql As String = DAL.DB.Select(
         ProfessorSumario.Columns.Pk_ProfessorSumario, _
@@ -116,7 +116,7 @@ Partial Public Class ImpressoesServicesNew
             Dim ListaOfertaTurno As New List(Of Integer)
             ListaOfertaTurno.Add(itmDataRow.Try("FK_OfertaTurno"))
 
-            Dim listaAux As New List(Of Integer)
+            Dim listaAux As List(Of Integer)
 
             ' Absences are taken for that exact date and lesson period, limited to the row's
             ' shift.
@@ -182,7 +182,7 @@ Partial Public Class ImpressoesServicesNew
         dtSumarios.Columns.Add("NumProcesso", GetType(Integer))
         dtSumarios.AcceptChanges()
 
-        Dim dsSumarios As New DataSet
+        Dim dsSumarios As DataSet
 
         If IDMatricula <> 0 Then
             dsSumarios = DAL.DB.Select(Matricula.Columns.Fk_Aluno, MatriculaComportamentoAluno.Columns.Data, Disciplina.Columns.NomeExtenso, MatriculaComportamentoAluno.Columns.Comportamento, MatriculaComportamentoAluno.Columns.Fk_Professor) _

@@ -67,11 +67,11 @@ Partial Public Class ImpressoesServicesNew
 
         Dim dtAvaliados = (New UtilService).GetDataSet(ConnString.SubsonicProviderHelpers.Recorrente, query).Tables(0)
 
-        Dim dvFaltas As DataView = dtAvaliados.AsDataView()
+        Dim dvAvaliados As DataView = dtAvaliados.AsDataView()
 
         ' Distinct subject and option group pairs, because the same subject can appear under
         ' different option groups.
-        Dim dtDiscPart = DirectCast(dvFaltas, DataView).ToTable(True, HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina)
+        Dim dtDiscPart = dvAvaliados.ToTable(True, HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina, HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina)
 
         Dim lstDisc = dtAvaliados.Distinct(HabilitacoesRecorrenteDisciplina.Columns.Fk_Disciplina)
 
@@ -106,7 +106,7 @@ Partial Public Class ImpressoesServicesNew
         Dim cc As Double = lstMatCur2.Count / 23
 
         For m As Double = 0 To cc 'Printing 23 disciplinas (at a time)
-            Dim lmc As New List(Of MatrizCurricular)
+            Dim lmc As List(Of MatrizCurricular)
             lmc = lstMatCur2.Take(Math.Min(23, lstMatCur2.Count)).ToList()
             ' Each page consumes its subjects from lstMatCur2, so the next pass takes the
             ' following 23.

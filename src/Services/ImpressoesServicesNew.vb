@@ -19,7 +19,7 @@ Namespace Services
             Dim DataTableFinalFaltas As New System.Data.DataTable
             Dim ListaDisciplinas As New List(Of String)
 
-            Dim Dataset As New DataSet
+            Dim Dataset As DataSet
 
 
             DataTableFinalFaltas.Columns.Add("Disciplina", GetType(String))
@@ -158,9 +158,9 @@ Namespace Services
                     ' Slots past the last student get number 0, no photo and an empty name.
                     If k <= (ListaAlunos.Count - 1) Then
                         If NumPautaTurmaProcesso Then
-                            ListaNumeros.Add(CInt(ListaAlunos(k).Processo))
+                            ListaNumeros.Add(ListaAlunos(k).Processo)
                         Else
-                            ListaNumeros.Add(CInt(ListaAlunos(k).NumOrdem))
+                            ListaNumeros.Add(ListaAlunos(k).NumOrdem)
                         End If
 
                         Dim Imagem As New GalmelioRecorrenteDAL.DALIMAGENS.Imagem(GalmelioRecorrenteDAL.DALIMAGENS.Imagem.Columns.Fk_Aluno, ListaAlunos(k).FK_Aluno)
