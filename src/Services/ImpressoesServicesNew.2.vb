@@ -32,7 +32,7 @@ Partial Public Class ImpressoesServicesNew
         toRet.AcceptChanges()
         ' Builds an IN list from the class's shift offerings. It limits the absence query to this
         ' class's offerings.
-        Dim arrAlunos As String = UtilService.BuildIN(ts.DaListaOfertasTurnoTurma(IDTurma), "")
+        Dim inOfertasTurno As String = UtilService.BuildIN(ts.DaListaOfertasTurnoTurma(IDTurma), "")
 
         sql = DB.Select(ProfessorSumario.Columns.Pk_ProfessorSumario, ProfessorSumario.Columns.DataSumario,
                        AnoLectivoTempoLectivo.Columns.Pk_AnoLectivoTempoLectivo,
@@ -100,7 +100,7 @@ Partial Public Class ImpressoesServicesNew
                 .InnerJoin(TipoFaltum.Pk_TipoFaltaColumn, TempoTipoFaltum.Fk_TipoFaltaColumn).BuildSqlStatement()
 
 
-        sqlFaltas = sqlFaltas & "WHERE " & "(" & LinhaMatricula.Columns.Fk_OfertaTurno & " IN " & arrAlunos & ")" _
+        sqlFaltas = sqlFaltas & "WHERE " & "(" & LinhaMatricula.Columns.Fk_OfertaTurno & " IN " & inOfertasTurno & ")" _
                         & " AND (" & LinhaMatriculaFaltum.Columns.DataFalta & " BETWEEN " _
                         & "CONVERT(DATETIME,'" & DataInicio.ToString("dd-MM-yyyy") & "',105) AND CONVERT(DATETIME,'" & DataFim.ToString("dd-MM-yyyy") & "',105)) "
 
@@ -141,7 +141,7 @@ Partial Public Class ImpressoesServicesNew
         For Each dr As DataRow In sumarioDT.Tables(0).Rows
             'Descobrir o ID do tempo correspondente ao sumario
             Dim idProf As Integer = InovarMais.Core.Extensions.Data.DataRows.Try(dr, ProfessorSumario.Columns.Fk_Professor, 0)
-            Dim sProf As String = ""
+            Dim faltasAlunos As String = ""
 
             Dim idTempoAtual As Integer = CInt(dr("Pk_AnoLectivoTempoLectivo"))
             If Not tempoCache.ContainsKey(idTempoAtual) Then
@@ -157,18 +157,18 @@ Partial Public Class ImpressoesServicesNew
             For Each dr2 As DataRow In faltasDT.Tables(0).Select("FK_OfertaTurno = " & CInt(dr("FK_OfertaTurno")) & " AND Tempo = " & tempoAtual & "")
                 'Se faltou, comparar datas com o ProfessorSumario
                 If UtilService.CDateMinha(dr2("DataFalta")) = UtilService.CDateMinha(dr("DataSumario")) Then
-                    Dim idAluno As Integer
+                    Dim numProcesso As Integer
                     If Not alunoNumCache.ContainsKey(dr2("FK_Aluno")) Then
                         Dim ia As New DALIDENT.IdentAluno(CInt(dr2("FK_Aluno")))
                         alunoNumCache.Add(dr2("FK_Aluno"), ia.NumeroProcesso)
                     End If
-                    idAluno = alunoNumCache(dr2("FK_Aluno"))
+                    numProcesso = alunoNumCache(dr2("FK_Aluno"))
                     ' Builds a comma-separated list of process numbers, for example "1520, 1634".
                     ' It stays empty when nobody was absent.
-                    If Trim(sProf) = "" Then
-                        sProf = idAluno
+                    If Trim(faltasAlunos) = "" Then
+                        faltasAlunos = numProcesso
                     Else
-                        sProf = sProf & ", " & idAluno
+                        faltasAlunos = faltasAlunos & ", " & numProcesso
                     End If
                 End If
             Next
@@ -201,7 +201,7 @@ Partial Public Class ImpressoesServicesNew
             End If
             ' NumModulo is always an empty string. Turma joins the year label and the class
             ' designation, for example "1(10) A".
-            toRet.Rows.Add(dr("DataSumario"), nomeDisciplinaTurno, p.Nome, dr("NumeroSumario"), dr("Tempo"), "", dr("DescricaoSumario"), sProf, CStr(dr("Ano")) & " " & CStr(dr("Turma")))
+            toRet.Rows.Add(dr("DataSumario"), nomeDisciplinaTurno, p.Nome, dr("NumeroSumario"), dr("Tempo"), "", dr("DescricaoSumario"), faltasAlunos, CStr(dr("Ano")) & " " & CStr(dr("Turma")))
         Next
 
         ' Accepting the added rows means the caller receives a table with no pending changes.
