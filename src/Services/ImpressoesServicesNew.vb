@@ -78,7 +78,7 @@ Namespace Services
                 ' single quotes.
                 Dim TotalFaltas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "'").Length
                 ' Only absences whose type letter is 'I' count as unjustified.
-                Dim Faltas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "' AND Falta = 'I'").Length
+                Dim FaltasInjustificadas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "' AND Falta = 'I'").Length
 
                 Dim FaltasString As String = ""
                 ' Without a sort string the rows keep table order, which follows the query's ORDER
@@ -92,7 +92,7 @@ Namespace Services
                         FaltasString &= " ; " & faltas_("Data") & "[" & faltas_("Falta") & "]"
                     End If
                 Next
-                DataTableFinalFaltas.Rows.Add(ListaDisciplinas(c), TotalFaltas, Faltas, FaltasString)
+                DataTableFinalFaltas.Rows.Add(ListaDisciplinas(c), TotalFaltas, FaltasInjustificadas, FaltasString)
                 DataTableFinalFaltas.AcceptChanges()
             Next
 
