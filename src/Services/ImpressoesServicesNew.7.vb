@@ -117,11 +117,11 @@ Partial Public Class ImpressoesServicesNew
 
             Dim dtClone As DataTable = dt.Copy
 
-            Dim lstPeriodosCodigos As New List(Of String)
+            Dim lstCabecalhos As New List(Of String)
             ' Headings are added in lmc order, the same order the values fill Disc1, Disc2 and so
             ' on for each student.
             For Each m1 In lmc
-                lstPeriodosCodigos.Add(discs.Find(Function(p) p.Pk_Disciplina = m1.Fk_Disciplina).Sigla)
+                lstCabecalhos.Add(discs.Find(Function(p) p.Pk_Disciplina = m1.Fk_Disciplina).Sigla)
             Next
 
             For Each aln In lstAlunos
@@ -151,7 +151,7 @@ Partial Public Class ImpressoesServicesNew
 
             dtClone.AcceptChanges()
 
-            lista.Add(New DTOListagemAlunosRegime(dtClone, lstPeriodosCodigos))
+            lista.Add(New DTOListagemAlunosRegime(dtClone, lstCabecalhos))
 
         Next
 
