@@ -156,7 +156,7 @@ Namespace Services
             Dim anoLectivoService As New AnoLectivoService
             Dim listDTOSemanadeAulas As List(Of DTOHorarioSemanal)
             Dim dtHorario As New DataTable
-            Dim dtResult As List(Of String)
+            Dim horasTempo As List(Of String)
 
 
             Dim IdAnoLectivo As Integer = 0
@@ -281,13 +281,13 @@ Namespace Services
                 Next
 
                 ' Item 0 is the start time of the period and item 1 is the end time.
-                dtResult = anoLectivoService.DaHoraInicioFimTempoLectivo(IDEscola, tur.AnoLectivo, HorarioSemanal.Tempo)
+                horasTempo = anoLectivoService.DaHoraInicioFimTempoLectivo(IDEscola, tur.AnoLectivo, HorarioSemanal.Tempo)
 
                 ' Periods with no start time, or with a start time of "00:00", are left out of the
                 ' table. The label stacks the start time over the end time, e.g. "08:30" & vbCrLf
                 ' & "09:20".
-                If dtResult(0) <> "00:00" And Trim(dtResult(0)) <> "" Then
-                    dtHorario.Rows.Add(dtResult(0) & vbCrLf & dtResult(1), disciplina2Feira, sala2Feira, disciplina3Feira, sala3Feira, disciplina4Feira, sala4Feira, disciplina5Feira, sala5Feira, disciplina6Feira, sala6Feira, disciplinaSab, salaSab)
+                If horasTempo(0) <> "00:00" And Trim(horasTempo(0)) <> "" Then
+                    dtHorario.Rows.Add(horasTempo(0) & vbCrLf & horasTempo(1), disciplina2Feira, sala2Feira, disciplina3Feira, sala3Feira, disciplina4Feira, sala4Feira, disciplina5Feira, sala5Feira, disciplina6Feira, sala6Feira, disciplinaSab, salaSab)
                     dtHorario.AcceptChanges()
                 End If
             Next
