@@ -19,7 +19,7 @@ Namespace Services
             Dim DataTableFinalFaltas As New System.Data.DataTable
             Dim ListaDisciplinas As New List(Of String)
 
-            Dim Dataset As New DataSet
+            Dim Dataset As DataSet
 
 
             DataTableFinalFaltas.Columns.Add("Disciplina", GetType(String))
@@ -78,7 +78,7 @@ Namespace Services
                 ' single quotes.
                 Dim TotalFaltas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "'").Length
                 ' Only absences whose type letter is 'I' count as unjustified.
-                Dim Faltas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "' AND Falta = 'I'").Length
+                Dim FaltasInjustificadas As Int32 = Dataset.Tables(0).Select("Disciplina = '" & Replace(ListaDisciplinas(c), "'", "''") & "' AND Falta = 'I'").Length
 
                 Dim FaltasString As String = ""
                 ' Without a sort string the rows keep table order, which follows the query's ORDER
@@ -92,7 +92,7 @@ Namespace Services
                         FaltasString &= " ; " & faltas_("Data") & "[" & faltas_("Falta") & "]"
                     End If
                 Next
-                DataTableFinalFaltas.Rows.Add(ListaDisciplinas(c), TotalFaltas, Faltas, FaltasString)
+                DataTableFinalFaltas.Rows.Add(ListaDisciplinas(c), TotalFaltas, FaltasInjustificadas, FaltasString)
                 DataTableFinalFaltas.AcceptChanges()
             Next
 
@@ -158,9 +158,9 @@ Namespace Services
                     ' Slots past the last student get number 0, no photo and an empty name.
                     If k <= (ListaAlunos.Count - 1) Then
                         If NumPautaTurmaProcesso Then
-                            ListaNumeros.Add(CInt(ListaAlunos(k).Processo))
+                            ListaNumeros.Add(ListaAlunos(k).Processo)
                         Else
-                            ListaNumeros.Add(CInt(ListaAlunos(k).NumOrdem))
+                            ListaNumeros.Add(ListaAlunos(k).NumOrdem)
                         End If
 
                         Dim Imagem As New GalmelioRecorrenteDAL.DALIMAGENS.Imagem(GalmelioRecorrenteDAL.DALIMAGENS.Imagem.Columns.Fk_Aluno, ListaAlunos(k).FK_Aluno)
