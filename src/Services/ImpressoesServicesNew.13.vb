@@ -152,11 +152,11 @@ Partial Public Class ImpressoesServicesNew
         Dim dicAlunos As Dictionary(Of Integer, DALIDENT.IdentAluno) = DaIdentAlunos(idsAlunos.ToList)
 
         Dim listSituacoes = (New SituacaoMatriculaCollection).Load.GetList
-        Dim ddasm = (New SalaNoExameCollection).Where(SalaNoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load().GetList
-        Dim salasParaExame = (New SalaParaExameCollection).Where(SalaParaExame.Columns.Pk_SalaParaExame, Comparison.In, ddasm.Distinct(SalaNoExame.Columns.Fk_SalaParaExame)).Load().GetList
+        Dim salasNoExame = (New SalaNoExameCollection).Where(SalaNoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load().GetList
+        Dim salasParaExame = (New SalaParaExameCollection).Where(SalaParaExame.Columns.Pk_SalaParaExame, Comparison.In, salasNoExame.Distinct(SalaNoExame.Columns.Fk_SalaParaExame)).Load().GetList
 
 
-        For Each salaNumExame In ddasm
+        For Each salaNumExame In salasNoExame
 
 
             Dim dt As New DataTable
