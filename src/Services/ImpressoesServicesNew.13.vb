@@ -51,16 +51,16 @@ Partial Public Class ImpressoesServicesNew
 
 
         For Each dr As DataRow In dtAlunos.Rows
-            Dim idAluno = dr.Try("Fk_Aluno", CInt(0))
+            Dim idAluno = dr.Try("Fk_Aluno", 0)
             ' DaIdentAlunos returns an entry for every id, so this lookup does not throw for
             ' students without an identity record.
             Dim identAluno = dicAlunos(idAluno)
 
-            Dim situacaoTurma As Integer = dr.Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, CInt(0))
+            Dim situacaoTurma As Integer = dr.Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
 
-            Dim anoTurma = dr.Try(Turma.Columns.Fk_Ano, CInt(0))
-            Dim grupoOpcao = dr.Try(MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, CInt(0))
-            Dim disciplina = dr.Try(MatrizCurricular.Columns.Fk_Disciplina, CInt(0))
+            Dim anoTurma = dr.Try(Turma.Columns.Fk_Ano, 0)
+            Dim grupoOpcao = dr.Try(MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0)
+            Dim disciplina = dr.Try(MatrizCurricular.Columns.Fk_Disciplina, 0)
 
             Dim situacaoModulo = SituacaoModuloService.GetSitacao(idAluno, disciplina, grupoOpcao, anoTurma, periodo)
 
@@ -210,7 +210,7 @@ Partial Public Class ImpressoesServicesNew
                 Dim designacaoSituacao As String = "--##--"
                 Dim situacaoTurma As Integer = 0
                 If linha.Count > 0 Then
-                    Dim anoTurma = linha.First.Try(Turma.Columns.Fk_Ano, CInt(0))
+                    Dim anoTurma = linha.First.Try(Turma.Columns.Fk_Ano, 0)
 
                     ' A non-zero module situation takes precedence, and the enrolment status is
                     ' used only when it is 0.
