@@ -114,21 +114,21 @@ Partial Public Class ImpressoesServicesNew
 
         Dim datas As New List(Of DataTable)
 
-        Dim id = 0
+        Dim grupoOpcao = 0
         ' The suffix is removed so the name can match Disciplina.NomeExtenso. It also selects the
         ' option group used to filter the exam. A later match overrides an earlier one, and the
         ' group stays 0 when there is no suffix.
         If nomeDisciplina.Contains(" (Geral 10/11)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Geral 10/11)", "")
-            id = 21
+            grupoOpcao = 21
         End If
         If nomeDisciplina.Contains(" (Esp. 10/11)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Esp. 10/11)", "")
-            id = 24
+            grupoOpcao = 24
         End If
         If nomeDisciplina.Contains(" (Esp. 12)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Esp. 12)", "")
-            id = 43
+            grupoOpcao = 43
         End If
 
 
@@ -140,7 +140,7 @@ Partial Public Class ImpressoesServicesNew
           .Where(ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(pkEpoca) _
         .And(ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplina.Pk_Disciplina) _
         .And(ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo) _
-        .And(ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(id) _
+        .And(ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(grupoOpcao) _
         .ExecuteAsCollection(Of ExameRecuperacaoCollection)().FirstOrDefault
 
         ' With no matching exam, the result is an empty list rather than Nothing.
@@ -214,7 +214,7 @@ Partial Public Class ImpressoesServicesNew
 
                     ' A non-zero module situation takes precedence, and the enrolment status is
                     ' used only when it is 0.
-                    situacaoTurma = SituacaoModuloService.GetSitacao(al.Key, disciplina.Pk_Disciplina, id, anoTurma, periodo)
+                    situacaoTurma = SituacaoModuloService.GetSitacao(al.Key, disciplina.Pk_Disciplina, grupoOpcao, anoTurma, periodo)
 
                     If situacaoTurma = 0 Then
                         situacaoTurma = linha(0).Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
