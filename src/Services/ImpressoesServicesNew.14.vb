@@ -60,9 +60,9 @@ Namespace Services
                 Return dt
             End If
 
-            Dim dataTuples As InscricaoExameCollection = New InscricaoExameCollection().Where(InscricaoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load()
+            Dim inscricoes As InscricaoExameCollection = New InscricaoExameCollection().Where(InscricaoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load()
 
-            Dim distinctAlunos = dataTuples.Distinct(InscricaoExame.Columns.Fk_Aluno)
+            Dim distinctAlunos = inscricoes.Distinct(InscricaoExame.Columns.Fk_Aluno)
             Dim identAlunos As Dictionary(Of Integer, InovarRecorrenteDAL.DALIDENT.IdentAluno) = DaIdentAlunos(distinctAlunos.ToList())
 
             ' All situations are loaded once so each row's lookup is done in memory.
@@ -85,7 +85,7 @@ Namespace Services
                 .And(Matricula.Columns.Fk_Aluno).In(distinctAlunos)
             Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
 
-            For Each inc As InscricaoExame In dataTuples
+            For Each inc As InscricaoExame In inscricoes
                 ' Every enrolled student must be in identAlunos, otherwise the dictionary indexer
                 ' throws KeyNotFoundException.
                 Dim aluno As InovarRecorrenteDAL.DALIDENT.IdentAluno = identAlunos(inc.Fk_Aluno)
@@ -211,12 +211,12 @@ Namespace Services
 
             ' The enrolments are read as raw rows, so null columns fall back to the defaults given
             ' to Try below.
-            Dim dataTuples As DataTable = DB.Select() _
+            Dim inscricoes As DataTable = DB.Select() _
             .From(InovarRecorrenteDAL.DAL.InscricaoExame.Schema) _
             .Where(InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exame.Pk_ExameRecuperacao) _
             .ExecuteDataSet().Tables(0)
 
-            Dim distinctAlunos = dataTuples.Distinct(InscricaoExame.Columns.Fk_Aluno)
+            Dim distinctAlunos = inscricoes.Distinct(InscricaoExame.Columns.Fk_Aluno)
             Dim identAlunos As Dictionary(Of Integer, InovarRecorrenteDAL.DALIDENT.IdentAluno) = DaIdentAlunos(distinctAlunos.ToList())
 
             Dim sitMat As List(Of SituacaoMatricula) = (New SituacaoMatriculaCollection()).Load().GetList()
@@ -236,7 +236,7 @@ Namespace Services
             Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
 
 
-            For Each drIncricao As DataRow In dataTuples.Rows
+            For Each drIncricao As DataRow In inscricoes.Rows
                 Dim fkAluno As Integer = drIncricao.Try("Fk_Aluno", 0)
                 Dim aluno As InovarRecorrenteDAL.DALIDENT.IdentAluno = identAlunos(fkAluno)
                 Dim row As DataRow() = ds1.Select("Fk_Aluno = " & fkAluno)
