@@ -71,7 +71,7 @@ Namespace Services
             ' Enrolment lines in situations 2, 3 and 5 are left out. DISTINCT covers all four
             ' columns, so a student in several classes gives several rows, and only the first is
             ' used below.
-            Dim times As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
+            Dim queryTurmas As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
                 .From(Matricula.Schema) _
                 .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
@@ -83,7 +83,7 @@ Namespace Services
                 .NotIn(2, 3, 5) _
                 .And(MatrizCurricular.Columns.Fk_Disciplina).IsEqualTo(disc.Pk_Disciplina) _
                 .And(Matricula.Columns.Fk_Aluno).In(distinctAlunos)
-            Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
+            Dim ds1 As DataTable = queryTurmas.ExecuteDataSet().Tables(0)
 
             For Each inc As InscricaoExame In inscricoes
                 ' Every enrolled student must be in identAlunos, otherwise the dictionary indexer
@@ -221,7 +221,7 @@ Namespace Services
 
             Dim sitMat As List(Of SituacaoMatricula) = (New SituacaoMatriculaCollection()).Load().GetList()
 
-            Dim times As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
+            Dim queryTurmas As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
                 .From(Matricula.Schema) _
                 .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
@@ -233,7 +233,7 @@ Namespace Services
                 .NotIn(2, 3, 5) _
                 .And(MatrizCurricular.Columns.Fk_Disciplina).IsEqualTo(disc.Pk_Disciplina) _
                 .And(Matricula.Columns.Fk_Aluno).In(distinctAlunos)
-            Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
+            Dim ds1 As DataTable = queryTurmas.ExecuteDataSet().Tables(0)
 
 
             For Each drIncricao As DataRow In inscricoes.Rows
