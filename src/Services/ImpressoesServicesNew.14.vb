@@ -92,7 +92,6 @@ Namespace Services
                 Dim row As DataRow() = ds1.Select("Fk_Aluno = " & inc.Fk_Aluno)
 
                 Dim sitMatReal As Integer = 0
-                Dim sitAbrev As String = ""
                 Dim desgTurma As String = ""
                 Dim turmaAno As Integer = 0
                 If row.Length > 0 Then
