@@ -153,13 +153,13 @@ Partial Public Class ImpressoesServicesNew
                                 .ExecuteDataSet
 
         For Each drDisc As DataRow In dadosMatricula.Tables(0).Rows
-            Dim segundaEspecialidade As Integer = drDisc(Turma.Columns.Fk_Ano)
+            Dim fkAno As Integer = drDisc(Turma.Columns.Fk_Ano)
             Dim designacaoTurma As String = drDisc(Turma.Columns.Designacao)
             Dim nomeDisciplina As String = drDisc(Disciplina.Columns.NomeExtenso)
             Dim anoTurma As String = ""
             ' Any year other than 14, 15 or 16 leaves the label without a prefix. For example,
             ' Fk_Ano 15 with class "A" gives "11º A".
-            Select Case segundaEspecialidade
+            Select Case fkAno
                 Case 14 : anoTurma = "10º "
                 Case 15 : anoTurma = "11º "
                 Case 16 : anoTurma = "12º "
