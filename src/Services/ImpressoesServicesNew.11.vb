@@ -100,13 +100,13 @@ Partial Public Class ImpressoesServicesNew
 
         Dim nomeDisciplinas As List(Of GalmelioRecorrenteDAL.DAL.Disciplina)
         Dim faltas As DataTable
-        Dim dt As GalmelioRecorrenteDAL.DALIDENT.IdentAluno
+        Dim aluno As GalmelioRecorrenteDAL.DALIDENT.IdentAluno
         Dim resultados As DataTable
         Dim strSQL As String
         Dim util As New UtilService
 
 
-        dt = New GalmelioRecorrenteDAL.DALIDENT.IdentAluno(idAluno)
+        aluno = New GalmelioRecorrenteDAL.DALIDENT.IdentAluno(idAluno)
 
 
         resultados = New DataTable
@@ -306,7 +306,7 @@ Partial Public Class ImpressoesServicesNew
             ' Values are added by position and must follow the column order built above. Campo1 to
             ' Campo9 get the fixed labels "Mod. 1" to "Mod. 9", and Campo23 to Campo31 get the
             ' matching grades.
-            resultados.Rows.Add(dt.Nome, dt.NumeroProcesso, disciplina.NomeExtenso, "Mod. 1", "Mod. 2", "Mod. 3", "Mod. 4", "Mod. 5", "Mod. 6", "Mod. 7", "Mod. 8", "Mod. 9", campo1, campo2, campo3, campo4, campo5, campo6, campo7, campo8, campo9, nFaltasInjustificadas, nFaltasJustificadas)
+            resultados.Rows.Add(aluno.Nome, aluno.NumeroProcesso, disciplina.NomeExtenso, "Mod. 1", "Mod. 2", "Mod. 3", "Mod. 4", "Mod. 5", "Mod. 6", "Mod. 7", "Mod. 8", "Mod. 9", campo1, campo2, campo3, campo4, campo5, campo6, campo7, campo8, campo9, nFaltasInjustificadas, nFaltasJustificadas)
 
         Next
 
