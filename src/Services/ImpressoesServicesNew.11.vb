@@ -231,21 +231,21 @@ Partial Public Class ImpressoesServicesNew
 
 
             ' Grades are matched by subject and option group.
-            Dim habilitacaoRecorrenteDisciplina2 As GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina = HabilitacoesRecorrenteDisciplina.Find(
+            Dim habilitacaoRecorrenteDisciplina As GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrenteDisciplina = HabilitacoesRecorrenteDisciplina.Find(
                 Function(p)
                     Return p.Fk_Disciplina = idDisciplina AndAlso p.Fk_GrupoOpcaoDisciplina = idGropoOpcaoDisciplinar
                 End Function)
 
 
             ' Lines with no grade record for their subject get no row on the sheet.
-            If habilitacaoRecorrenteDisciplina2 Is Nothing Then
+            If habilitacaoRecorrenteDisciplina Is Nothing Then
                 Continue For
             End If
 
 
             habilitacaoRecorrenteDisciplinaModulos = habilitacoesRecorrenteModulos.FindAll(
                 Function(p)
-                    Return p.Fk_HabilitacoesRecorrenteDisciplinas = habilitacaoRecorrenteDisciplina2.Pk_HabilitacoesRecorrenteDisciplinas
+                    Return p.Fk_HabilitacoesRecorrenteDisciplinas = habilitacaoRecorrenteDisciplina.Pk_HabilitacoesRecorrenteDisciplinas
                 End Function)
 
             Dim campo1 = "--"
