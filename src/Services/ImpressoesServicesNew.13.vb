@@ -51,16 +51,16 @@ Partial Public Class ImpressoesServicesNew
 
 
         For Each dr As DataRow In dtAlunos.Rows
-            Dim idAluno = dr.Try("Fk_Aluno", CInt(0))
+            Dim idAluno = dr.Try("Fk_Aluno", 0)
             ' DaIdentAlunos returns an entry for every id, so this lookup does not throw for
             ' students without an identity record.
             Dim identAluno = dicAlunos(idAluno)
 
-            Dim situacaoTurma As Integer = dr.Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, CInt(0))
+            Dim situacaoTurma As Integer = dr.Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)
 
-            Dim anoTurma = dr.Try(Turma.Columns.Fk_Ano, CInt(0))
-            Dim grupoOpcao = dr.Try(MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, CInt(0))
-            Dim disciplina = dr.Try(MatrizCurricular.Columns.Fk_Disciplina, CInt(0))
+            Dim anoTurma = dr.Try(Turma.Columns.Fk_Ano, 0)
+            Dim grupoOpcao = dr.Try(MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0)
+            Dim disciplina = dr.Try(MatrizCurricular.Columns.Fk_Disciplina, 0)
 
             Dim situacaoModulo = SituacaoModuloService.GetSitacao(idAluno, disciplina, grupoOpcao, anoTurma, periodo)
 
@@ -114,21 +114,21 @@ Partial Public Class ImpressoesServicesNew
 
         Dim datas As New List(Of DataTable)
 
-        Dim id = 0
+        Dim grupoOpcao = 0
         ' The suffix is removed so the name can match Disciplina.NomeExtenso. It also selects the
         ' option group used to filter the exam. A later match overrides an earlier one, and the
         ' group stays 0 when there is no suffix.
         If nomeDisciplina.Contains(" (Geral 10/11)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Geral 10/11)", "")
-            id = 21
+            grupoOpcao = 21
         End If
         If nomeDisciplina.Contains(" (Esp. 10/11)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Esp. 10/11)", "")
-            id = 24
+            grupoOpcao = 24
         End If
         If nomeDisciplina.Contains(" (Esp. 12)") Then
             nomeDisciplina = nomeDisciplina.Replace(" (Esp. 12)", "")
-            id = 43
+            grupoOpcao = 43
         End If
 
 
@@ -140,7 +140,7 @@ Partial Public Class ImpressoesServicesNew
           .Where(ExameRecuperacao.Columns.Fk_EpocaRecuperacao).IsEqualTo(pkEpoca) _
         .And(ExameRecuperacao.Columns.Fk_Disciplina).IsEqualTo(disciplina.Pk_Disciplina) _
         .And(ExameRecuperacao.Columns.IDsModulos).IsEqualTo(modulo) _
-        .And(ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(id) _
+        .And(ExameRecuperacao.Columns.Fk_GrupoOpcaoDisciplinar).IsEqualTo(grupoOpcao) _
         .ExecuteAsCollection(Of ExameRecuperacaoCollection)().FirstOrDefault
 
         ' With no matching exam, the result is an empty list rather than Nothing.
@@ -152,11 +152,11 @@ Partial Public Class ImpressoesServicesNew
         Dim dicAlunos As Dictionary(Of Integer, DALIDENT.IdentAluno) = DaIdentAlunos(idsAlunos.ToList)
 
         Dim listSituacoes = (New SituacaoMatriculaCollection).Load.GetList
-        Dim ddasm = (New SalaNoExameCollection).Where(SalaNoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load().GetList
-        Dim salasParaExame = (New SalaParaExameCollection).Where(SalaParaExame.Columns.Pk_SalaParaExame, Comparison.In, ddasm.Distinct(SalaNoExame.Columns.Fk_SalaParaExame)).Load().GetList
+        Dim salasNoExame = (New SalaNoExameCollection).Where(SalaNoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load().GetList
+        Dim salasParaExame = (New SalaParaExameCollection).Where(SalaParaExame.Columns.Pk_SalaParaExame, Comparison.In, salasNoExame.Distinct(SalaNoExame.Columns.Fk_SalaParaExame)).Load().GetList
 
 
-        For Each salaNumExame In ddasm
+        For Each salaNumExame In salasNoExame
 
 
             Dim dt As New DataTable
@@ -210,11 +210,11 @@ Partial Public Class ImpressoesServicesNew
                 Dim designacaoSituacao As String = "--##--"
                 Dim situacaoTurma As Integer = 0
                 If linha.Count > 0 Then
-                    Dim anoTurma = linha.First.Try(Turma.Columns.Fk_Ano, CInt(0))
+                    Dim anoTurma = linha.First.Try(Turma.Columns.Fk_Ano, 0)
 
                     ' A non-zero module situation takes precedence, and the enrolment status is
                     ' used only when it is 0.
-                    situacaoTurma = SituacaoModuloService.GetSitacao(al.Key, disciplina.Pk_Disciplina, id, anoTurma, periodo)
+                    situacaoTurma = SituacaoModuloService.GetSitacao(al.Key, disciplina.Pk_Disciplina, grupoOpcao, anoTurma, periodo)
 
                     If situacaoTurma = 0 Then
                         situacaoTurma = linha(0).Try(LinhaMatricula.Columns.Fk_SituacaoMatricula, 0)

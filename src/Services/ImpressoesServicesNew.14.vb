@@ -60,9 +60,9 @@ Namespace Services
                 Return dt
             End If
 
-            Dim dataTuples As InscricaoExameCollection = New InscricaoExameCollection().Where(InscricaoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load()
+            Dim inscricoes As InscricaoExameCollection = New InscricaoExameCollection().Where(InscricaoExame.Columns.Fk_ExameRecuperacao, exame.Pk_ExameRecuperacao).Load()
 
-            Dim distinctAlunos = dataTuples.Distinct(InscricaoExame.Columns.Fk_Aluno)
+            Dim distinctAlunos = inscricoes.Distinct(InscricaoExame.Columns.Fk_Aluno)
             Dim identAlunos As Dictionary(Of Integer, InovarRecorrenteDAL.DALIDENT.IdentAluno) = DaIdentAlunos(distinctAlunos.ToList())
 
             ' All situations are loaded once so each row's lookup is done in memory.
@@ -71,7 +71,7 @@ Namespace Services
             ' Enrolment lines in situations 2, 3 and 5 are left out. DISTINCT covers all four
             ' columns, so a student in several classes gives several rows, and only the first is
             ' used below.
-            Dim times As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
+            Dim queryTurmas As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
                 .From(Matricula.Schema) _
                 .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
@@ -83,16 +83,15 @@ Namespace Services
                 .NotIn(2, 3, 5) _
                 .And(MatrizCurricular.Columns.Fk_Disciplina).IsEqualTo(disc.Pk_Disciplina) _
                 .And(Matricula.Columns.Fk_Aluno).In(distinctAlunos)
-            Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
+            Dim ds1 As DataTable = queryTurmas.ExecuteDataSet().Tables(0)
 
-            For Each inc As InscricaoExame In dataTuples
+            For Each inc As InscricaoExame In inscricoes
                 ' Every enrolled student must be in identAlunos, otherwise the dictionary indexer
                 ' throws KeyNotFoundException.
                 Dim aluno As InovarRecorrenteDAL.DALIDENT.IdentAluno = identAlunos(inc.Fk_Aluno)
                 Dim row As DataRow() = ds1.Select("Fk_Aluno = " & inc.Fk_Aluno)
 
                 Dim sitMatReal As Integer = 0
-                Dim sitAbrev As String = ""
                 Dim desgTurma As String = ""
                 Dim turmaAno As Integer = 0
                 If row.Length > 0 Then
@@ -211,17 +210,17 @@ Namespace Services
 
             ' The enrolments are read as raw rows, so null columns fall back to the defaults given
             ' to Try below.
-            Dim dataTuples As DataTable = DB.Select() _
+            Dim inscricoes As DataTable = DB.Select() _
             .From(InovarRecorrenteDAL.DAL.InscricaoExame.Schema) _
             .Where(InscricaoExame.Columns.Fk_ExameRecuperacao).IsEqualTo(exame.Pk_ExameRecuperacao) _
             .ExecuteDataSet().Tables(0)
 
-            Dim distinctAlunos = dataTuples.Distinct(InscricaoExame.Columns.Fk_Aluno)
+            Dim distinctAlunos = inscricoes.Distinct(InscricaoExame.Columns.Fk_Aluno)
             Dim identAlunos As Dictionary(Of Integer, InovarRecorrenteDAL.DALIDENT.IdentAluno) = DaIdentAlunos(distinctAlunos.ToList())
 
             Dim sitMat As List(Of SituacaoMatricula) = (New SituacaoMatriculaCollection()).Load().GetList()
 
-            Dim times As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
+            Dim queryTurmas As SqlQuery = DB.Select("DISTINCT " & Matricula.Columns.Fk_Aluno & " Fk_Aluno", LinhaMatricula.Columns.Fk_SituacaoMatricula, Turma.Columns.Designacao & " Designacao", Turma.Columns.Fk_Ano) _
                 .From(Matricula.Schema) _
                 .InnerJoin(LinhaMatricula.Fk_MatriculaColumn, Matricula.Pk_MatriculaColumn) _
                 .InnerJoin(OfertaTurno.Pk_OfertaTurnoColumn, LinhaMatricula.Fk_OfertaTurnoColumn) _
@@ -233,10 +232,10 @@ Namespace Services
                 .NotIn(2, 3, 5) _
                 .And(MatrizCurricular.Columns.Fk_Disciplina).IsEqualTo(disc.Pk_Disciplina) _
                 .And(Matricula.Columns.Fk_Aluno).In(distinctAlunos)
-            Dim ds1 As DataTable = times.ExecuteDataSet().Tables(0)
+            Dim ds1 As DataTable = queryTurmas.ExecuteDataSet().Tables(0)
 
 
-            For Each drIncricao As DataRow In dataTuples.Rows
+            For Each drIncricao As DataRow In inscricoes.Rows
                 Dim fkAluno As Integer = drIncricao.Try("Fk_Aluno", 0)
                 Dim aluno As InovarRecorrenteDAL.DALIDENT.IdentAluno = identAlunos(fkAluno)
                 Dim row As DataRow() = ds1.Select("Fk_Aluno = " & fkAluno)
