@@ -125,10 +125,10 @@ Public Class CursoRecorrenteService
             Dim modads2 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
             Dim modads3 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
 
-            ' num is the last index. With no modules it is -1, so the loop does not run and every
+            ' ultimoIndice is the last index. With no modules it is -1, so the loop does not run and every
             ' slot stays empty.
-            Dim num As Integer = lMods.Count - 1
-            For i As Integer = 0 To num
+            Dim ultimoIndice As Integer = lMods.Count - 1
+            For i As Integer = 0 To ultimoIndice
                 Dim nota As Double = lMods(i).Nota
                 Dim nota2 As String = New UtilService().IfZeroReturnVal(nota, "")
                 ' When the grade is zero and the module has a situation, the displayed text
@@ -143,48 +143,48 @@ Public Class CursoRecorrenteService
 
                 Dim m As New DTOMenuMatriculaModuloNew(lMods(i).Pk_HabilitacoesRecorrenteDisciplinasModulos, lMods(i).Fk_Modulo, lMods(i).Nota, lMods(i).DataNota, lMods(i).Fk_Situacao, nota2)
 
-                ' Modules are placed into slots by how many the discipline has (num is count minus
+                ' Modules are placed into slots by how many the discipline has (ultimoIndice is count minus
                 ' one). Three modules go to modads..modads3, six go to mod10_x then mod11_x, and
                 ' nine fill all slots in that order. For example, with six modules the fourth (i =
                 ' 3) becomes mod11_1. Any other count leaves every slot empty.
                 Select Case True
-                    Case num = 2 And i = 0
+                    Case ultimoIndice = 2 And i = 0
                         modads = m
-                    Case num = 2 And i = 1
+                    Case ultimoIndice = 2 And i = 1
                         modads2 = m
-                    Case num = 2 And i = 2
+                    Case ultimoIndice = 2 And i = 2
                         modads3 = m
 
-                    Case num = 5 And i = 0
+                    Case ultimoIndice = 5 And i = 0
                         mod10_1 = m
-                    Case num = 5 And i = 1
+                    Case ultimoIndice = 5 And i = 1
                         mod10_2 = m
-                    Case num = 5 And i = 2
+                    Case ultimoIndice = 5 And i = 2
                         mod10_3 = m
-                    Case num = 5 And i = 3
+                    Case ultimoIndice = 5 And i = 3
                         mod11_1 = m
-                    Case num = 5 And i = 4
+                    Case ultimoIndice = 5 And i = 4
                         mod11_2 = m
-                    Case num = 5 And i = 5
+                    Case ultimoIndice = 5 And i = 5
                         mod11_3 = m
 
-                    Case num = 8 And i = 0
+                    Case ultimoIndice = 8 And i = 0
                         mod10_1 = m
-                    Case num = 8 And i = 1
+                    Case ultimoIndice = 8 And i = 1
                         mod10_2 = m
-                    Case num = 8 And i = 2
+                    Case ultimoIndice = 8 And i = 2
                         mod10_3 = m
-                    Case num = 8 And i = 3
+                    Case ultimoIndice = 8 And i = 3
                         mod11_1 = m
-                    Case num = 8 And i = 4
+                    Case ultimoIndice = 8 And i = 4
                         mod11_2 = m
-                    Case num = 8 And i = 5
+                    Case ultimoIndice = 8 And i = 5
                         mod11_3 = m
-                    Case num = 8 And i = 6
+                    Case ultimoIndice = 8 And i = 6
                         modads = m
-                    Case num = 8 And i = 7
+                    Case ultimoIndice = 8 And i = 7
                         modads2 = m
-                    Case num = 8 And i = 8
+                    Case ultimoIndice = 8 And i = 8
                         modads3 = m
                 End Select
             Next
@@ -390,8 +390,8 @@ Public Class CursoRecorrenteService
             Dim modads2 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
             Dim modads3 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
 
-            Dim num As Integer = lMods.Count - 1
-            For i As Integer = 0 To num
+            Dim ultimoIndice As Integer = lMods.Count - 1
+            For i As Integer = 0 To ultimoIndice
                 Dim nota As Double = lMods(i).Nota
                 Dim nota2 As String = New UtilService().IfZeroReturnVal(nota, "")
 
@@ -441,43 +441,43 @@ Public Class CursoRecorrenteService
 
                     Case Else
                         Select Case True
-                            Case num = 2 And i = 0
+                            Case ultimoIndice = 2 And i = 0
                                 modads = m
-                            Case num = 2 And i = 1
+                            Case ultimoIndice = 2 And i = 1
                                 modads2 = m
-                            Case num = 2 And i = 2
+                            Case ultimoIndice = 2 And i = 2
                                 modads3 = m
 
-                            Case num = 5 And i = 0
+                            Case ultimoIndice = 5 And i = 0
                                 mod10_1 = m
-                            Case num = 5 And i = 1
+                            Case ultimoIndice = 5 And i = 1
                                 mod10_2 = m
-                            Case num = 5 And i = 2
+                            Case ultimoIndice = 5 And i = 2
                                 mod10_3 = m
-                            Case num = 5 And i = 3
+                            Case ultimoIndice = 5 And i = 3
                                 mod11_1 = m
-                            Case num = 5 And i = 4
+                            Case ultimoIndice = 5 And i = 4
                                 mod11_2 = m
-                            Case num = 5 And i = 5
+                            Case ultimoIndice = 5 And i = 5
                                 mod11_3 = m
 
-                            Case num = 8 And i = 0
+                            Case ultimoIndice = 8 And i = 0
                                 mod10_1 = m
-                            Case num = 8 And i = 1
+                            Case ultimoIndice = 8 And i = 1
                                 mod10_2 = m
-                            Case num = 8 And i = 2
+                            Case ultimoIndice = 8 And i = 2
                                 mod10_3 = m
-                            Case num = 8 And i = 3
+                            Case ultimoIndice = 8 And i = 3
                                 mod11_1 = m
-                            Case num = 8 And i = 4
+                            Case ultimoIndice = 8 And i = 4
                                 mod11_2 = m
-                            Case num = 8 And i = 5
+                            Case ultimoIndice = 8 And i = 5
                                 mod11_3 = m
-                            Case num = 8 And i = 6
+                            Case ultimoIndice = 8 And i = 6
                                 modads = m
-                            Case num = 8 And i = 7
+                            Case ultimoIndice = 8 And i = 7
                                 modads2 = m
-                            Case num = 8 And i = 8
+                            Case ultimoIndice = 8 And i = 8
                                 modads3 = m
                         End Select
                 End Select
