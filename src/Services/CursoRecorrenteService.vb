@@ -61,12 +61,12 @@ Public Class CursoRecorrenteService
             .Where(OfertaCurricular.Fk_TurmaColumn).IsEqualTo(idTurma).ExecuteDataSet.Tables(0)
         If dtCurso.Rows.Count = 0 Then Return lMenus
 
-        Dim idCurso As Integer = dtCurso.Rows(0)(0)
+        Dim codigoInterno As Integer = dtCurso.Rows(0)(0)
 
 
         ' The internal code is matched again so that only the official course (CursoOficial
         ' nonzero) with that code is taken.
-        Dim cursoObj As Curso = DB.Select().From(Curso.Schema).Where(Curso.Columns.CodigoInterno).IsEqualTo(idCurso) _
+        Dim cursoObj As Curso = DB.Select().From(Curso.Schema).Where(Curso.Columns.CodigoInterno).IsEqualTo(codigoInterno) _
             .And(Curso.Columns.CursoOficial).IsNotEqualTo(0).ExecuteSingle(Of Curso)()
         If cursoObj Is Nothing Then Return lMenus
 
