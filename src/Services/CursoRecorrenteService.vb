@@ -396,7 +396,6 @@ Public Class CursoRecorrenteService
                 Dim nota2 As String = New UtilService().IfZeroReturnVal(nota, "")
 
                 If lMods(i).Nota = 0 Then
-                    Dim j As Integer = i
 
                     ' Unlike DaRegistosDaMatriculaHabilitacao, a zero grade only shows a situation
                     ' abbreviation when the discipline is in this enrolment and its line's
@@ -406,7 +405,7 @@ Public Class CursoRecorrenteService
                             Case 2, 3, 4
 
 
-                                Dim intSit As Integer = lMods(j).Fk_Situacao
+                                Dim intSit As Integer = lMods(i).Fk_Situacao
 
                                 ' The module's own situation takes precedence, and the enrolment
                                 ' line's situation is used only when the module has none.
