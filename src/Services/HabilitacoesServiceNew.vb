@@ -202,16 +202,16 @@ Public Class HabilitacoesServiceNew
     ''' Deletes a qualification with all its subjects and modules, and logs the deletion first.
     ''' </summary>
     Sub ApagaCurriculo(idHabilitacao As Integer, user As String)
-        Dim modules = Lists.Distinct(Of HabilitacoesRecorrenteDisciplina)((New HabilitacoesRecorrenteDisciplinaCollection).Where(HabilitacoesRecorrenteDisciplina.Columns.Fk_HabilitacoesRecorrente, idHabilitacao).Load, HabilitacoesRecorrenteDisciplina.Columns.Pk_HabilitacoesRecorrenteDisciplinas)
+        Dim distinctDisc = Lists.Distinct(Of HabilitacoesRecorrenteDisciplina)((New HabilitacoesRecorrenteDisciplinaCollection).Where(HabilitacoesRecorrenteDisciplina.Columns.Fk_HabilitacoesRecorrente, idHabilitacao).Load, HabilitacoesRecorrenteDisciplina.Columns.Pk_HabilitacoesRecorrenteDisciplinas)
         ' Loaded before anything is deleted, so the student key can still be read for the log.
-        Dim aluno = New HabilitacoesRecorrente(idHabilitacao)
+        Dim hab = New HabilitacoesRecorrente(idHabilitacao)
         Dim log As New Log()
-        log.Assuntos = "Habilitação pk_aluno:" & aluno.Fk_Aluno & "apagada."
+        log.Assuntos = "Habilitação pk_aluno:" & hab.Fk_Aluno & "apagada."
         ' The user name is cut to at most 50 characters before it is stored.
         log.Save(Left(user, 50))
         ' Modules go first, then subjects, then the qualification, so no child row is left
         ' pointing at a deleted parent.
-        DB.Delete.From(HabilitacoesRecorrenteDisciplinasModulo.Schema).Where(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).In(modules).Execute
+        DB.Delete.From(HabilitacoesRecorrenteDisciplinasModulo.Schema).Where(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).In(distinctDisc).Execute
         ActiveRecord(Of HabilitacoesRecorrenteDisciplina).Delete(HabilitacoesRecorrenteDisciplina.Columns.Fk_HabilitacoesRecorrente, idHabilitacao)
         ActiveRecord(Of HabilitacoesRecorrente).Delete(idHabilitacao)
     End Sub
