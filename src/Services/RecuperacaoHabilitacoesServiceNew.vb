@@ -257,7 +257,7 @@ Namespace Services
             For Each row As DataRow In dt2.Rows
                 Dim idAluno As Integer = CInt(row(DAL.Matricula.Columns.Fk_Aluno))
                 Dim idCurso As Integer = CInt(row(DAL.Curso.Columns.Pk_Curso))
-                Dim dataRow1 As DataRow() = dt.Select(DAL.Matricula.Columns.Fk_Aluno & " = " & idAluno & " AND " & DAL.Curso.Columns.Pk_Curso & " = " & idCurso)
+                Dim rowsAlunoCurso As DataRow() = dt.Select(DAL.Matricula.Columns.Fk_Aluno & " = " & idAluno & " AND " & DAL.Curso.Columns.Pk_Curso & " = " & idCurso)
 
                 Dim hdt As DAL.HabilitacoesRecorrente = DaHabilitacao(idAluno, idCurso)
                 Dim hab As DTOHabilitacaoDoAluno = srv.DaHabilitacaoDoAluno(hdt.Pk_HabilitacoesRecorrente)
@@ -268,7 +268,7 @@ Namespace Services
                     Dim idDiscip As Integer = dRow.FK_Disciplina
                     Dim idGrupo As Integer = dRow.FK_GrupoOpcaoDisciplinar
 
-                    Dim dRowData As List(Of DataRow) = dataRow1.Where(Function(x) x.Try(DAL.Disciplina.Columns.Pk_Disciplina, 0) = idDiscip And x.Try(DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0) = idGrupo).ToList()
+                    Dim dRowData As List(Of DataRow) = rowsAlunoCurso.Where(Function(x) x.Try(DAL.Disciplina.Columns.Pk_Disciplina, 0) = idDiscip And x.Try(DAL.MatrizCurricular.Columns.Fk_GrupoOpcaoDisciplinar, 0) = idGrupo).ToList()
 
                     If dRowData.Count = 0 Then
                         Continue For
