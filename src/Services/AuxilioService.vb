@@ -27,11 +27,11 @@ Public Class AuxilioService
             ' Only Fk_Ano 14, 15 and 16 get a prefix. Any other value leaves ano empty, so the
             ' label is the designation alone.
             Select Case t.Fk_Ano
-                Case 14
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                     ano = "10º "
-                Case 15
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                     ano = "11º "
-                Case 16
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                     ano = "12º "
             End Select
             dt.Rows.Add(t.Pk_Turma, ano & t.Designacao)

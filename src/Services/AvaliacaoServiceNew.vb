@@ -23,9 +23,9 @@ Public Class AvaliacaoServiceNew
         ' GlobalX classes take the modules of years 14, 15 and 16, joined in that order. A module
         ' id found in more than one year appears more than once.
         If t.GlobalX Then
-            Dim l As List(Of Integer) = ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, 14)
-            l.AddRange(ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, 15))
-            l.AddRange(ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, 16))
+            Dim l As List(Of Integer) = ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, Nivel_IdadeEnum.Nivel_ID_Mais_10)
+            l.AddRange(ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, Nivel_IdadeEnum.Nivel_ID_Mais_11))
+            l.AddRange(ts.DaListaModulosParaAnoMatricula(mc.Fk_Disciplina, mc.Fk_GrupoOpcaoDisciplinar, mc.Fk_Curso, Nivel_IdadeEnum.Nivel_ID_Mais_12))
 
 
             Return l

@@ -214,7 +214,7 @@ Public Class CursoRecorrenteService
         ' and 16 takes Modulo12_x. Any other value leaves every id at zero, and a slot with id zero
         ' (no module) is not saved.
         Select Case idAno
-            Case 14
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                 modT1 = hab.Modulo10_1.Pk_HabModulo
                 modT2 = hab.Modulo10_2.Pk_HabModulo
                 modT3 = hab.Modulo10_3.Pk_HabModulo
@@ -222,7 +222,7 @@ Public Class CursoRecorrenteService
                 sitT1 = hab.Modulo10_1.Fk_Situacao
                 sitT2 = hab.Modulo10_2.Fk_Situacao
                 sitT3 = hab.Modulo10_3.Fk_Situacao
-            Case 15
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                 modT1 = hab.Modulo11_1.Pk_HabModulo
                 modT2 = hab.Modulo11_2.Pk_HabModulo
                 modT3 = hab.Modulo11_3.Pk_HabModulo
@@ -230,7 +230,7 @@ Public Class CursoRecorrenteService
                 sitT1 = hab.Modulo11_1.Fk_Situacao
                 sitT2 = hab.Modulo11_2.Fk_Situacao
                 sitT3 = hab.Modulo11_3.Fk_Situacao
-            Case 16
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                 modT1 = hab.Modulo12_1.Pk_HabModulo
                 modT2 = hab.Modulo12_2.Pk_HabModulo
                 modT3 = hab.Modulo12_3.Pk_HabModulo
