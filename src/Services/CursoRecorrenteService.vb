@@ -61,12 +61,12 @@ Public Class CursoRecorrenteService
             .Where(OfertaCurricular.Fk_TurmaColumn).IsEqualTo(idTurma).ExecuteDataSet.Tables(0)
         If dtCurso.Rows.Count = 0 Then Return lMenus
 
-        Dim idCurso As Integer = dtCurso.Rows(0)(0)
+        Dim codigoInterno As Integer = dtCurso.Rows(0)(0)
 
 
         ' The internal code is matched again so that only the official course (CursoOficial
         ' nonzero) with that code is taken.
-        Dim cursoObj As Curso = DB.Select().From(Curso.Schema).Where(Curso.Columns.CodigoInterno).IsEqualTo(idCurso) _
+        Dim cursoObj As Curso = DB.Select().From(Curso.Schema).Where(Curso.Columns.CodigoInterno).IsEqualTo(codigoInterno) _
             .And(Curso.Columns.CursoOficial).IsNotEqualTo(0).ExecuteSingle(Of Curso)()
         If cursoObj Is Nothing Then Return lMenus
 
@@ -125,10 +125,10 @@ Public Class CursoRecorrenteService
             Dim modads2 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
             Dim modads3 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
 
-            ' num is the last index. With no modules it is -1, so the loop does not run and every
+            ' ultimoIndice is the last index. With no modules it is -1, so the loop does not run and every
             ' slot stays empty.
-            Dim num As Integer = lMods.Count - 1
-            For i As Integer = 0 To num
+            Dim ultimoIndice As Integer = lMods.Count - 1
+            For i As Integer = 0 To ultimoIndice
                 Dim nota As Double = lMods(i).Nota
                 Dim nota2 As String = New UtilService().IfZeroReturnVal(nota, "")
                 ' When the grade is zero and the module has a situation, the displayed text
@@ -143,48 +143,48 @@ Public Class CursoRecorrenteService
 
                 Dim m As New DTOMenuMatriculaModuloNew(lMods(i).Pk_HabilitacoesRecorrenteDisciplinasModulos, lMods(i).Fk_Modulo, lMods(i).Nota, lMods(i).DataNota, lMods(i).Fk_Situacao, nota2)
 
-                ' Modules are placed into slots by how many the discipline has (num is count minus
+                ' Modules are placed into slots by how many the discipline has (ultimoIndice is count minus
                 ' one). Three modules go to modads..modads3, six go to mod10_x then mod11_x, and
                 ' nine fill all slots in that order. For example, with six modules the fourth (i =
                 ' 3) becomes mod11_1. Any other count leaves every slot empty.
                 Select Case True
-                    Case num = 2 And i = 0
+                    Case ultimoIndice = 2 And i = 0
                         modads = m
-                    Case num = 2 And i = 1
+                    Case ultimoIndice = 2 And i = 1
                         modads2 = m
-                    Case num = 2 And i = 2
+                    Case ultimoIndice = 2 And i = 2
                         modads3 = m
 
-                    Case num = 5 And i = 0
+                    Case ultimoIndice = 5 And i = 0
                         mod10_1 = m
-                    Case num = 5 And i = 1
+                    Case ultimoIndice = 5 And i = 1
                         mod10_2 = m
-                    Case num = 5 And i = 2
+                    Case ultimoIndice = 5 And i = 2
                         mod10_3 = m
-                    Case num = 5 And i = 3
+                    Case ultimoIndice = 5 And i = 3
                         mod11_1 = m
-                    Case num = 5 And i = 4
+                    Case ultimoIndice = 5 And i = 4
                         mod11_2 = m
-                    Case num = 5 And i = 5
+                    Case ultimoIndice = 5 And i = 5
                         mod11_3 = m
 
-                    Case num = 8 And i = 0
+                    Case ultimoIndice = 8 And i = 0
                         mod10_1 = m
-                    Case num = 8 And i = 1
+                    Case ultimoIndice = 8 And i = 1
                         mod10_2 = m
-                    Case num = 8 And i = 2
+                    Case ultimoIndice = 8 And i = 2
                         mod10_3 = m
-                    Case num = 8 And i = 3
+                    Case ultimoIndice = 8 And i = 3
                         mod11_1 = m
-                    Case num = 8 And i = 4
+                    Case ultimoIndice = 8 And i = 4
                         mod11_2 = m
-                    Case num = 8 And i = 5
+                    Case ultimoIndice = 8 And i = 5
                         mod11_3 = m
-                    Case num = 8 And i = 6
+                    Case ultimoIndice = 8 And i = 6
                         modads = m
-                    Case num = 8 And i = 7
+                    Case ultimoIndice = 8 And i = 7
                         modads2 = m
-                    Case num = 8 And i = 8
+                    Case ultimoIndice = 8 And i = 8
                         modads3 = m
                 End Select
             Next
@@ -214,7 +214,7 @@ Public Class CursoRecorrenteService
         ' and 16 takes Modulo12_x. Any other value leaves every id at zero, and a slot with id zero
         ' (no module) is not saved.
         Select Case idAno
-            Case 14
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                 modT1 = hab.Modulo10_1.Pk_HabModulo
                 modT2 = hab.Modulo10_2.Pk_HabModulo
                 modT3 = hab.Modulo10_3.Pk_HabModulo
@@ -222,7 +222,7 @@ Public Class CursoRecorrenteService
                 sitT1 = hab.Modulo10_1.Fk_Situacao
                 sitT2 = hab.Modulo10_2.Fk_Situacao
                 sitT3 = hab.Modulo10_3.Fk_Situacao
-            Case 15
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                 modT1 = hab.Modulo11_1.Pk_HabModulo
                 modT2 = hab.Modulo11_2.Pk_HabModulo
                 modT3 = hab.Modulo11_3.Pk_HabModulo
@@ -230,7 +230,7 @@ Public Class CursoRecorrenteService
                 sitT1 = hab.Modulo11_1.Fk_Situacao
                 sitT2 = hab.Modulo11_2.Fk_Situacao
                 sitT3 = hab.Modulo11_3.Fk_Situacao
-            Case 16
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                 modT1 = hab.Modulo12_1.Pk_HabModulo
                 modT2 = hab.Modulo12_2.Pk_HabModulo
                 modT3 = hab.Modulo12_3.Pk_HabModulo
@@ -390,13 +390,12 @@ Public Class CursoRecorrenteService
             Dim modads2 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
             Dim modads3 As DTOMenuMatriculaModuloNew = sxEmpty.Clone
 
-            Dim num As Integer = lMods.Count - 1
-            For i As Integer = 0 To num
+            Dim ultimoIndice As Integer = lMods.Count - 1
+            For i As Integer = 0 To ultimoIndice
                 Dim nota As Double = lMods(i).Nota
                 Dim nota2 As String = New UtilService().IfZeroReturnVal(nota, "")
 
                 If lMods(i).Nota = 0 Then
-                    Dim j As Integer = i
 
                     ' Unlike DaRegistosDaMatriculaHabilitacao, a zero grade only shows a situation
                     ' abbreviation when the discipline is in this enrolment and its line's
@@ -406,7 +405,7 @@ Public Class CursoRecorrenteService
                             Case 2, 3, 4
 
 
-                                Dim intSit As Integer = lMods(j).Fk_Situacao
+                                Dim intSit As Integer = lMods(i).Fk_Situacao
 
                                 ' The module's own situation takes precedence, and the enrolment
                                 ' line's situation is used only when the module has none.
@@ -441,43 +440,43 @@ Public Class CursoRecorrenteService
 
                     Case Else
                         Select Case True
-                            Case num = 2 And i = 0
+                            Case ultimoIndice = 2 And i = 0
                                 modads = m
-                            Case num = 2 And i = 1
+                            Case ultimoIndice = 2 And i = 1
                                 modads2 = m
-                            Case num = 2 And i = 2
+                            Case ultimoIndice = 2 And i = 2
                                 modads3 = m
 
-                            Case num = 5 And i = 0
+                            Case ultimoIndice = 5 And i = 0
                                 mod10_1 = m
-                            Case num = 5 And i = 1
+                            Case ultimoIndice = 5 And i = 1
                                 mod10_2 = m
-                            Case num = 5 And i = 2
+                            Case ultimoIndice = 5 And i = 2
                                 mod10_3 = m
-                            Case num = 5 And i = 3
+                            Case ultimoIndice = 5 And i = 3
                                 mod11_1 = m
-                            Case num = 5 And i = 4
+                            Case ultimoIndice = 5 And i = 4
                                 mod11_2 = m
-                            Case num = 5 And i = 5
+                            Case ultimoIndice = 5 And i = 5
                                 mod11_3 = m
 
-                            Case num = 8 And i = 0
+                            Case ultimoIndice = 8 And i = 0
                                 mod10_1 = m
-                            Case num = 8 And i = 1
+                            Case ultimoIndice = 8 And i = 1
                                 mod10_2 = m
-                            Case num = 8 And i = 2
+                            Case ultimoIndice = 8 And i = 2
                                 mod10_3 = m
-                            Case num = 8 And i = 3
+                            Case ultimoIndice = 8 And i = 3
                                 mod11_1 = m
-                            Case num = 8 And i = 4
+                            Case ultimoIndice = 8 And i = 4
                                 mod11_2 = m
-                            Case num = 8 And i = 5
+                            Case ultimoIndice = 8 And i = 5
                                 mod11_3 = m
-                            Case num = 8 And i = 6
+                            Case ultimoIndice = 8 And i = 6
                                 modads = m
-                            Case num = 8 And i = 7
+                            Case ultimoIndice = 8 And i = 7
                                 modads2 = m
-                            Case num = 8 And i = 8
+                            Case ultimoIndice = 8 And i = 8
                                 modads3 = m
                         End Select
                 End Select
