@@ -210,10 +210,10 @@ Namespace Services
 
             ' If the year has no periods, or the highest period is null, the grid runs from period
             ' 1 to 15.
-            Dim maxTempologreat As Integer = 15
+            Dim maxTempo As Integer = 15
             If anoletivo.Tables(0).Rows.Count <> 0 Then
                 If anoletivo.Tables(0).Rows(0)(0) IsNot DBNull.Value Then
-                    maxTempologreat = anoletivo.Tables(0).Rows(0)(0)
+                    maxTempo = anoletivo.Tables(0).Rows(0)(0)
                 End If
 
             End If
@@ -278,28 +278,27 @@ Namespace Services
 
                 Dim dia As Date = datas(indiceDia)
 
-                For tmp As Integer = 1 To maxTempologreat
+                For tempo As Integer = 1 To maxTempo
 
                     ' DataTable.Select takes date literals as #month/day/year#, whatever the
                     ' current culture.
                     Dim row() As DataRow = _
-                        horarioDs.Tables(0).Select(HorarioData.Columns.TempoLectivo & " = " & tmp & " AND " & HorarioData.Columns.Data & " = #" & dia.Month & "/" & dia.Day & "/" & dia.Year & "#")
+                        horarioDs.Tables(0).Select(HorarioData.Columns.TempoLectivo & " = " & tempo & " AND " & HorarioData.Columns.Data & " = #" & dia.Month & "/" & dia.Day & "/" & dia.Year & "#")
 
                     ' An empty slot still gets a period row and a cell with an empty detail list.
                     ' This gives the grid every period on every day.
                     If row.Count = 0 Then
 
-                        Dim semana As New DTOHorarioSemanal
-                        Dim _tmpTMP As Integer = tmp
-                        If Not tempos.ContainsKey(_tmpTMP) Then
-                            tempos(_tmpTMP) = New DTOHorarioSemanal
+                        Dim semana As DTOHorarioSemanal
+                        If Not tempos.ContainsKey(tempo) Then
+                            tempos(tempo) = New DTOHorarioSemanal
                         End If
-                        semana = tempos(_tmpTMP)
-                        semana.Tempo = _tmpTMP
+                        semana = tempos(tempo)
+                        semana.Tempo = tempo
 
                         semana.FK_Turma = idTurma
 
-                        Dim _dInd As String = dia.ToShortDateString & _tmpTMP
+                        Dim _dInd As String = dia.ToShortDateString & tempo
 
                         If Not _dateLista.ContainsKey(_dInd) Then
                             _dateLista(_dInd) = New DTOHorarioDatas
@@ -336,7 +335,7 @@ Namespace Services
                     ' Several entries can share one day and period, for example one per shift.
                     ' Their details are appended to the same cell via AddRange.
                     For Each r As DataRow In row
-                        Dim semana As New DTOHorarioSemanal
+                        Dim semana As DTOHorarioSemanal
                         Dim _tmp As Integer = CInt(r(HorarioData.Columns.TempoLectivo))
 
                         If Not tempos.ContainsKey(_tmp) Then
