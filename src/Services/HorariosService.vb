@@ -238,11 +238,11 @@ Namespace Services
                 .In(horarioDs.Tables(0).Distinct(Of Integer)(HorarioData.Columns.Fk_OfertaTurno)).ExecuteDataSet()
 
 
-            Dim _listaDisciplinas As New List(Of Integer)
+            Dim _listaOfertasCurriculares As New List(Of Integer)
             ' Entries with FK_OfertaTurno = 0 have no shift, so the shift query above cannot
             ' return their subject. They are looked up by curricular offer instead.
             For Each _rowq As DataRow In horarioDs.Tables(0).Select("FK_OfertaTurno = 0")
-                _listaDisciplinas.Add(_rowq("FK_OfertaCurricular"))
+                _listaOfertasCurriculares.Add(_rowq("FK_OfertaCurricular"))
             Next
 
             Dim _dse3 As DataSet = DAL.DB.Select(New [Aggregate](Disciplina.Columns.Sigla, "Sigla", AggregateFunction.GroupBy), _
@@ -252,7 +252,7 @@ Namespace Services
            .InnerJoin(MatrizCurricular.Pk_MatrizCurricularColumn, OfertaCurricular.Fk_MatrizCurricularColumn) _
            .InnerJoin(Disciplina.Pk_DisciplinaColumn, MatrizCurricular.Fk_DisciplinaColumn) _
            .Where(OfertaCurricular.Columns.Pk_OfertaCurricular) _
-           .In(_listaDisciplinas).ExecuteDataSet()
+           .In(_listaOfertasCurriculares).ExecuteDataSet()
 
             For Each row As DataRow In _dse3.Tables(0).Rows
                 ' Column order must match the select above: Sigla, Pk_Disciplina, Numero,
@@ -345,14 +345,14 @@ Namespace Services
                         semana.Tempo = _tmp
                         semana.FK_Turma = idTurma
 
-                        Dim _daas As New List(Of DTOHorarioDatasDetalhes)
+                        Dim detalhes As New List(Of DTOHorarioDatasDetalhes)
 
-                        For kok As Integer = 0 To _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
+                        For indiceLinha As Integer = 0 To _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
                                                                          " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno))).Length - 1
 
                             Dim row2 As DataRow = _
                                 _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
-                                                                             " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno)))(kok)
+                                                                             " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno)))(indiceLinha)
 
                             Dim _lTurno As Integer = CInt(row2("Numero"))
                             Dim _sigla As String = ""
@@ -380,7 +380,7 @@ Namespace Services
                                 salaa = _sala(r(HorarioData.Columns.Fk_Sala)).Abreviatura
                             End If
 
-                            _daas.Add(New DTOHorarioDatasDetalhes(r(HorarioData.Columns.Pk_HorarioDatas), r(HorarioData.Columns.Fk_OfertaTurno), _
+                            detalhes.Add(New DTOHorarioDatasDetalhes(r(HorarioData.Columns.Pk_HorarioDatas), r(HorarioData.Columns.Fk_OfertaTurno), _
                                                                  _sigla, r(HorarioData.Columns.Fk_Sala), _
                                                                 salaa, r(HorarioData.Columns.Fk_OfertaCurricular)))
 
@@ -396,7 +396,7 @@ Namespace Services
                         Dim dtmp As DTOHorarioDatas = _dateLista(_ind)
 
                         dtmp.Data = dia
-                        dtmp.DetalhesHorario.AddRange(_daas)
+                        dtmp.DetalhesHorario.AddRange(detalhes)
 
                         Select Case dia.DayOfWeek
                             Case DayOfWeek.Monday
