@@ -62,7 +62,6 @@ Public Class PautaR18Service
 
             If matriculasRows.Length <> 0 Then
                 aluno.id = DataRows.Try(matriculasRows.First, GalmelioRecorrenteDAL.DAL.Matricula.Columns.Fk_Aluno, 0)
-                Dim tmpIDmatricula As Integer = idMatricula
                 Dim ordem = DataRows.Try(matriculasRows.First, Matricula.Columns.NumeroOrdemTurma, 0)
 
                 Dim habilitacoesRows = dtHabilitacoes.Select(String.Concat(GalmelioRecorrenteDAL.DAL.HabilitacoesRecorrente.Columns.Fk_Aluno, " = ", aluno.id))
@@ -104,18 +103,18 @@ Public Class PautaR18Service
                             dmod = periodo
                         Case 6
                             Select Case myAno
-                                Case 14
+                                Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                                     dmod = periodo
-                                Case 15, 16
+                                Case Nivel_IdadeEnum.Nivel_ID_Mais_11, Nivel_IdadeEnum.Nivel_ID_Mais_12
                                     dmod = periodo + 3
                             End Select
                         Case 9
                             Select Case myAno
-                                Case 14
+                                Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                                     dmod = periodo
-                                Case 15
+                                Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                                     dmod = periodo + 3
-                                Case 16
+                                Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                                     dmod = periodo + 6
 
                             End Select
@@ -202,12 +201,12 @@ Public Class PautaR18Service
 
                     'Classificador Geral da disciplina - se a disciplina tiver notas  (modulos de faltas aosTipos de Falta)
                     Dim R1 = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & idLinhamatricula & _
-                                             " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = " & 1)
+                                             " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = " & OpcoesTipoFaltaEnum.Faltas_Injustificadas)
 
                     ' Absence type 4 fills the FJ column and type 1 fills the FI column. Index 2
                     ' is the COUNT column that Faltas returns.
                     Dim R4 = dtFaltas.Select(LinhaMatricula.Columns.Pk_LinhaMatricula & " = " & idLinhamatricula & _
-                                             " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = " & 4)
+                                             " AND " & TempoTipoFaltum.Columns.Fk_TipoFalta & " = " & OpcoesTipoFaltaEnum.Faltas_Justificadas)
 
                     Dim F1 As Integer = 0
                     Dim F4 As Integer = 0
@@ -247,9 +246,9 @@ Public Class PautaR18Service
 
                 Next
                 ' Each of these checks loads the enrolment lines again, once per student.
-                Dim eAnulacao As Boolean = EAnulacaoAverbamento(tmpIDmatricula)
-                Dim eEx As Boolean = EExcluidoPorFaltasAverbamento(tmpIDmatricula)
-                Dim eMt As Boolean = EMTAverbamento(tmpIDmatricula)
+                Dim eAnulacao As Boolean = EAnulacaoAverbamento(idMatricula)
+                Dim eEx As Boolean = EExcluidoPorFaltasAverbamento(idMatricula)
+                Dim eMt As Boolean = EMTAverbamento(idMatricula)
                 Dim anoL As New GalmelioRecorrenteDAL.DAL.AnoLectivo(GalmelioRecorrenteDAL.DAL.AnoLectivo.Columns.Ano, dtTurma.AnoLectivo)
 
                 Dim textoDtSituacao As String = New UtilService().IfDefaultDataReturnVal(dataSituacaoLm, "")
