@@ -27,7 +27,7 @@ Namespace Services
                 Dim dataGrupo As Date = CDate(dr(NotificacaoProfessor.Columns.Data))
                 Dim idProfProf As Integer = CInt(dr(NotificacaoProfessor.Columns.Fk_ProfessorProfissional))
 
-                Dim origens As New List(Of NotificacaoProfessor)
+                Dim origens As List(Of NotificacaoProfessor)
                 If idProfProf <> 0 Then
                     origens = notificacoesRecebidas.FindAll(Function(x) x.Fk_ProfessorProfissional = idProfProf And x.Data.Date = dataGrupo.Date And x.ApagadoDestinatario = 0)
                 Else
@@ -50,7 +50,7 @@ Namespace Services
                 Dim dataGrupo As Date = CDate(dr(NotificacaoProfessor.Columns.Data))
                 Dim idProfProf As Integer = CInt(dr(NotificacaoProfessor.Columns.Fk_ProfessorDestinatarioProfissional))
 
-                Dim origens As New List(Of NotificacaoProfessor)
+                Dim origens As List(Of NotificacaoProfessor)
                 If idProfProf <> 0 Then
                     origens = notificacoesEnviadas.FindAll(Function(x) x.Fk_ProfessorDestinatarioProfissional = idProfProf And x.Data.Date = dataGrupo.Date And x.Apagado = 0)
                 Else
