@@ -210,10 +210,10 @@ Namespace Services
 
             ' If the year has no periods, or the highest period is null, the grid runs from period
             ' 1 to 15.
-            Dim maxTempologreat As Integer = 15
+            Dim maxTempo As Integer = 15
             If anoletivo.Tables(0).Rows.Count <> 0 Then
                 If anoletivo.Tables(0).Rows(0)(0) IsNot DBNull.Value Then
-                    maxTempologreat = anoletivo.Tables(0).Rows(0)(0)
+                    maxTempo = anoletivo.Tables(0).Rows(0)(0)
                 End If
 
             End If
@@ -238,11 +238,11 @@ Namespace Services
                 .In(horarioDs.Tables(0).Distinct(Of Integer)(HorarioData.Columns.Fk_OfertaTurno)).ExecuteDataSet()
 
 
-            Dim _listaDisciplinas As New List(Of Integer)
+            Dim _listaOfertasCurriculares As New List(Of Integer)
             ' Entries with FK_OfertaTurno = 0 have no shift, so the shift query above cannot
             ' return their subject. They are looked up by curricular offer instead.
             For Each _rowq As DataRow In horarioDs.Tables(0).Select("FK_OfertaTurno = 0")
-                _listaDisciplinas.Add(_rowq("FK_OfertaCurricular"))
+                _listaOfertasCurriculares.Add(_rowq("FK_OfertaCurricular"))
             Next
 
             Dim _dse3 As DataSet = DAL.DB.Select(New [Aggregate](Disciplina.Columns.Sigla, "Sigla", AggregateFunction.GroupBy), _
@@ -252,7 +252,7 @@ Namespace Services
            .InnerJoin(MatrizCurricular.Pk_MatrizCurricularColumn, OfertaCurricular.Fk_MatrizCurricularColumn) _
            .InnerJoin(Disciplina.Pk_DisciplinaColumn, MatrizCurricular.Fk_DisciplinaColumn) _
            .Where(OfertaCurricular.Columns.Pk_OfertaCurricular) _
-           .In(_listaDisciplinas).ExecuteDataSet()
+           .In(_listaOfertasCurriculares).ExecuteDataSet()
 
             For Each row As DataRow In _dse3.Tables(0).Rows
                 ' Column order must match the select above: Sigla, Pk_Disciplina, Numero,
@@ -278,28 +278,27 @@ Namespace Services
 
                 Dim dia As Date = datas(indiceDia)
 
-                For tmp As Integer = 1 To maxTempologreat
+                For tempo As Integer = 1 To maxTempo
 
                     ' DataTable.Select takes date literals as #month/day/year#, whatever the
                     ' current culture.
                     Dim row() As DataRow = _
-                        horarioDs.Tables(0).Select(HorarioData.Columns.TempoLectivo & " = " & tmp & " AND " & HorarioData.Columns.Data & " = #" & dia.Month & "/" & dia.Day & "/" & dia.Year & "#")
+                        horarioDs.Tables(0).Select(HorarioData.Columns.TempoLectivo & " = " & tempo & " AND " & HorarioData.Columns.Data & " = #" & dia.Month & "/" & dia.Day & "/" & dia.Year & "#")
 
                     ' An empty slot still gets a period row and a cell with an empty detail list.
                     ' This gives the grid every period on every day.
                     If row.Count = 0 Then
 
-                        Dim semana As New DTOHorarioSemanal
-                        Dim _tmpTMP As Integer = tmp
-                        If Not tempos.ContainsKey(_tmpTMP) Then
-                            tempos(_tmpTMP) = New DTOHorarioSemanal
+                        Dim semana As DTOHorarioSemanal
+                        If Not tempos.ContainsKey(tempo) Then
+                            tempos(tempo) = New DTOHorarioSemanal
                         End If
-                        semana = tempos(_tmpTMP)
-                        semana.Tempo = _tmpTMP
+                        semana = tempos(tempo)
+                        semana.Tempo = tempo
 
                         semana.FK_Turma = idTurma
 
-                        Dim _dInd As String = dia.ToShortDateString & _tmpTMP
+                        Dim _dInd As String = dia.ToShortDateString & tempo
 
                         If Not _dateLista.ContainsKey(_dInd) Then
                             _dateLista(_dInd) = New DTOHorarioDatas
@@ -336,7 +335,7 @@ Namespace Services
                     ' Several entries can share one day and period, for example one per shift.
                     ' Their details are appended to the same cell via AddRange.
                     For Each r As DataRow In row
-                        Dim semana As New DTOHorarioSemanal
+                        Dim semana As DTOHorarioSemanal
                         Dim _tmp As Integer = CInt(r(HorarioData.Columns.TempoLectivo))
 
                         If Not tempos.ContainsKey(_tmp) Then
@@ -346,14 +345,14 @@ Namespace Services
                         semana.Tempo = _tmp
                         semana.FK_Turma = idTurma
 
-                        Dim _daas As New List(Of DTOHorarioDatasDetalhes)
+                        Dim detalhes As New List(Of DTOHorarioDatasDetalhes)
 
-                        For kok As Integer = 0 To _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
+                        For indiceLinha As Integer = 0 To _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
                                                                          " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno))).Length - 1
 
                             Dim row2 As DataRow = _
                                 _dse2.Tables(0).Select("Fk_OfertaCurricular = " & CInt(r(HorarioData.Columns.Fk_OfertaCurricular)) & _
-                                                                             " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno)))(kok)
+                                                                             " AND Pk_OfertaTurno = " & CInt(r(HorarioData.Columns.Fk_OfertaTurno)))(indiceLinha)
 
                             Dim _lTurno As Integer = CInt(row2("Numero"))
                             Dim _sigla As String = ""
@@ -381,7 +380,7 @@ Namespace Services
                                 salaa = _sala(r(HorarioData.Columns.Fk_Sala)).Abreviatura
                             End If
 
-                            _daas.Add(New DTOHorarioDatasDetalhes(r(HorarioData.Columns.Pk_HorarioDatas), r(HorarioData.Columns.Fk_OfertaTurno), _
+                            detalhes.Add(New DTOHorarioDatasDetalhes(r(HorarioData.Columns.Pk_HorarioDatas), r(HorarioData.Columns.Fk_OfertaTurno), _
                                                                  _sigla, r(HorarioData.Columns.Fk_Sala), _
                                                                 salaa, r(HorarioData.Columns.Fk_OfertaCurricular)))
 
@@ -397,7 +396,7 @@ Namespace Services
                         Dim dtmp As DTOHorarioDatas = _dateLista(_ind)
 
                         dtmp.Data = dia
-                        dtmp.DetalhesHorario.AddRange(_daas)
+                        dtmp.DetalhesHorario.AddRange(detalhes)
 
                         Select Case dia.DayOfWeek
                             Case DayOfWeek.Monday
