@@ -26,7 +26,6 @@ Public Class Sige3Service_36
     ''' Returns the first group of type aluno, or 0 when the service has none.
     ''' </summary>
     Private Function DaIDGrupoAlunosSige(ByVal ws As SIGE3WebServiceSoap) As Integer
-        Dim ListaGrupos As New List(Of WSUtilizadorGrupo)
         For Each g As WSUtilizadorGrupo In ws.GetAllGrupo()
             If g.Tipo = UtilizadorGrupoTipos.aluno Then
                 Return g.ID
@@ -135,13 +134,12 @@ Public Class Sige3Service_36
         End If
 
 
-        Dim nEscInovar As String
         Dim nEscSIGE3 As String
         Select Case UCase(Trim(Escalao))
             Case "A", "B", "C", "POPHA", "POPHB", "POPH A", "POPH B"
                 For Each escalaoSige In EscaloesSige
-                    nEscInovar = Trim(Replace(Replace(escalaoSige.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(nEscInovar) = UCase(Trim(Escalao)) Then
+                    nEscSIGE3 = Trim(Replace(Replace(escalaoSige.Nome, "Escalão", ""), "Escalao", ""))
+                    If UCase(nEscSIGE3) = UCase(Trim(Escalao)) Then
                         Return escalaoSige
                     End If
                 Next
