@@ -277,7 +277,7 @@ Public Class Sige3Service_36
 
 
         Dim IDMatriculaAluno As Integer = (New MatriculaService).DaIDMatriculaAluno(PKALuno, PKTurma)
-        Dim RegimeTurmaProfissional As New WSRegimeEnsino
+        Dim RegimeTurmaProfissional As WSRegimeEnsino
         RegimeTurmaProfissional = DaRegimeTurmaProfissional(ws)
         Dim turmaSige As New WSTurma
         Dim anoSige As New WSAno
@@ -298,7 +298,6 @@ Public Class Sige3Service_36
         Dim colAlunosTurma As List(Of DTOListaAlunosDirectorTurma) = ts.DaListaAlunosTurma(PKTurma)
 
         Dim Lista_idAlunos As List(Of Integer)
-        Lista_idAlunos = New List(Of Integer)
         Lista_idAlunos = colAlunosTurma.Select(Function(XX) (XX.FK_Aluno)).Distinct.ToList
         Dim ListaAlunos As List(Of DALIDENT.IdentAluno) = DaListaIdentificacoes(Lista_idAlunos)
 
@@ -423,7 +422,7 @@ Public Class Sige3Service_36
         Dim IDGrupoAlunos As Integer = DaIDGrupoAlunosSige(ws)
 
 
-        Dim RegimeTurmaProfissional As New WSRegimeEnsino
+        Dim RegimeTurmaProfissional As WSRegimeEnsino
         RegimeTurmaProfissional = DaRegimeTurmaProfissional(ws)
         For Each tu In ListaT
 
@@ -442,7 +441,7 @@ Public Class Sige3Service_36
 
             Dim colAlunosTurma As List(Of DTOListaAlunosDirectorTurma) = ts.DaListaAlunosTurma(tu.PK_Turma)
 
-            Dim Lista_idAlunos As New List(Of Integer)
+            Dim Lista_idAlunos As List(Of Integer)
 
             Lista_idAlunos = colAlunosTurma.Select(Function(XX) (XX.FK_Aluno)).Distinct.ToList
             Dim ListaAlunos As List(Of DALIDENT.IdentAluno) = DaListaIdentificacoes(Lista_idAlunos)
