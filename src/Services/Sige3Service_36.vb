@@ -305,11 +305,11 @@ Public Class Sige3Service_36
         ' Only Fk_Ano 14, 15 and 16 map to years "10", "11" and "12". Any other value leaves
         ' anoSige as a new, unsaved WSAno.
         Select Case tB.Fk_Ano
-            Case 14 'curso EFA deve ser o mesmo ano...
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_10 'curso EFA deve ser o mesmo ano...
                 anoSige = DaAnoSige(ws, AnosSige, "10")
-            Case 15
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                 anoSige = DaAnoSige(ws, AnosSige, "11")
-            Case 16
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                 anoSige = DaAnoSige(ws, AnosSige, "12")
         End Select
 
@@ -447,11 +447,11 @@ Public Class Sige3Service_36
             Dim ListaAlunos As List(Of DALIDENT.IdentAluno) = DaListaIdentificacoes(Lista_idAlunos)
 
             Select Case tB.Fk_Ano
-                Case 14 'curso EFA deve ser o mesmo ano...
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_10 'curso EFA deve ser o mesmo ano...
                     anoSige = DaAnoSige(ws, AnosSige, "10")
-                Case 15
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                     anoSige = DaAnoSige(ws, AnosSige, "11")
-                Case 16
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                     anoSige = DaAnoSige(ws, AnosSige, "12")
             End Select
             ' Walks the raw class list, not the distinct IDs, so a student listed twice is sent
