@@ -289,12 +289,12 @@ Public Class CriaEE
 
     End Function
 
-    Private Function DAIDConcelho(ByVal CodFreg As String) As Integer
+    Private Function DAIDConcelho(ByVal CodConcelho As String) As Integer
         Dim Q As String
         Dim dtc As DataTable
 
         Q = ""
-        Q = "SELECT PK_ConcelhosMISI FROM Concelhos_MISI WHERE (CodConc = '" & Replace(CodFreg, "'", "''") & "') GROUP BY PK_ConcelhosMISI"
+        Q = "SELECT PK_ConcelhosMISI FROM Concelhos_MISI WHERE (CodConc = '" & Replace(CodConcelho, "'", "''") & "') GROUP BY PK_ConcelhosMISI"
 
         dtc = SQL.Q(BdItem.Estatistica, Q)
 
@@ -310,12 +310,12 @@ Public Class CriaEE
 
     End Function
 
-    Private Function DAIDDistrito(ByVal CodFreg As String) As Integer
+    Private Function DAIDDistrito(ByVal CodDistrito As String) As Integer
         Dim Q As String
         Dim dtd As DataTable
 
         Q = ""
-        Q = "SELECT  PK_DistritosMISI FROM Distritos_MISI WHERE (CodDist = '" & Replace(CodFreg, "'", "''") & "') GROUP BY PK_DistritosMISI"
+        Q = "SELECT  PK_DistritosMISI FROM Distritos_MISI WHERE (CodDist = '" & Replace(CodDistrito, "'", "''") & "') GROUP BY PK_DistritosMISI"
 
         dtd = SQL.Q(BdItem.Estatistica, Q)
 
