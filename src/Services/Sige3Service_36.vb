@@ -26,7 +26,6 @@ Public Class Sige3Service_36
     ''' Returns the first group of type aluno, or 0 when the service has none.
     ''' </summary>
     Private Function DaIDGrupoAlunosSige(ByVal ws As SIGE3WebServiceSoap) As Integer
-        Dim ListaGrupos As New List(Of WSUtilizadorGrupo)
         For Each g As WSUtilizadorGrupo In ws.GetAllGrupo()
             If g.Tipo = UtilizadorGrupoTipos.aluno Then
                 Return g.ID
@@ -135,13 +134,12 @@ Public Class Sige3Service_36
         End If
 
 
-        Dim nEscInovar As String
         Dim nEscSIGE3 As String
         Select Case UCase(Trim(Escalao))
             Case "A", "B", "C", "POPHA", "POPHB", "POPH A", "POPH B"
                 For Each escalaoSige In EscaloesSige
-                    nEscInovar = Trim(Replace(Replace(escalaoSige.Nome, "Escalão", ""), "Escalao", ""))
-                    If UCase(nEscInovar) = UCase(Trim(Escalao)) Then
+                    nEscSIGE3 = Trim(Replace(Replace(escalaoSige.Nome, "Escalão", ""), "Escalao", ""))
+                    If UCase(nEscSIGE3) = UCase(Trim(Escalao)) Then
                         Return escalaoSige
                     End If
                 Next
@@ -279,7 +277,7 @@ Public Class Sige3Service_36
 
 
         Dim IDMatriculaAluno As Integer = (New MatriculaService).DaIDMatriculaAluno(PKALuno, PKTurma)
-        Dim RegimeTurmaProfissional As New WSRegimeEnsino
+        Dim RegimeTurmaProfissional As WSRegimeEnsino
         RegimeTurmaProfissional = DaRegimeTurmaProfissional(ws)
         Dim turmaSige As New WSTurma
         Dim anoSige As New WSAno
@@ -300,7 +298,6 @@ Public Class Sige3Service_36
         Dim colAlunosTurma As List(Of DTOListaAlunosDirectorTurma) = ts.DaListaAlunosTurma(PKTurma)
 
         Dim Lista_idAlunos As List(Of Integer)
-        Lista_idAlunos = New List(Of Integer)
         Lista_idAlunos = colAlunosTurma.Select(Function(XX) (XX.FK_Aluno)).Distinct.ToList
         Dim ListaAlunos As List(Of DALIDENT.IdentAluno) = DaListaIdentificacoes(Lista_idAlunos)
 
@@ -308,11 +305,11 @@ Public Class Sige3Service_36
         ' Only Fk_Ano 14, 15 and 16 map to years "10", "11" and "12". Any other value leaves
         ' anoSige as a new, unsaved WSAno.
         Select Case tB.Fk_Ano
-            Case 14 'curso EFA deve ser o mesmo ano...
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_10 'curso EFA deve ser o mesmo ano...
                 anoSige = DaAnoSige(ws, AnosSige, "10")
-            Case 15
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                 anoSige = DaAnoSige(ws, AnosSige, "11")
-            Case 16
+            Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                 anoSige = DaAnoSige(ws, AnosSige, "12")
         End Select
 
@@ -425,7 +422,7 @@ Public Class Sige3Service_36
         Dim IDGrupoAlunos As Integer = DaIDGrupoAlunosSige(ws)
 
 
-        Dim RegimeTurmaProfissional As New WSRegimeEnsino
+        Dim RegimeTurmaProfissional As WSRegimeEnsino
         RegimeTurmaProfissional = DaRegimeTurmaProfissional(ws)
         For Each tu In ListaT
 
@@ -444,17 +441,17 @@ Public Class Sige3Service_36
 
             Dim colAlunosTurma As List(Of DTOListaAlunosDirectorTurma) = ts.DaListaAlunosTurma(tu.PK_Turma)
 
-            Dim Lista_idAlunos As New List(Of Integer)
+            Dim Lista_idAlunos As List(Of Integer)
 
             Lista_idAlunos = colAlunosTurma.Select(Function(XX) (XX.FK_Aluno)).Distinct.ToList
             Dim ListaAlunos As List(Of DALIDENT.IdentAluno) = DaListaIdentificacoes(Lista_idAlunos)
 
             Select Case tB.Fk_Ano
-                Case 14 'curso EFA deve ser o mesmo ano...
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_10 'curso EFA deve ser o mesmo ano...
                     anoSige = DaAnoSige(ws, AnosSige, "10")
-                Case 15
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                     anoSige = DaAnoSige(ws, AnosSige, "11")
-                Case 16
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                     anoSige = DaAnoSige(ws, AnosSige, "12")
             End Select
             ' Walks the raw class list, not the distinct IDs, so a student listed twice is sent
