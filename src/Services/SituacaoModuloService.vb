@@ -29,8 +29,7 @@ Public Class SituacaoModuloService
             .OrderAsc(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).ExecuteDataSet.Tables(0)
 
         For Each idHabDisciplina In dtModulos.Distinct(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas)
-            Dim idHabD As Integer = idHabDisciplina
-            Dim modulos As List(Of DataRow) = dtModulos.Rows.Cast(Of DataRow).Where(Function(r) r.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas, 0) = idHabD).ToList
+            Dim modulos As List(Of DataRow) = dtModulos.Rows.Cast(Of DataRow).Where(Function(r) r.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas, 0) = idHabDisciplina).ToList
             If modulos(0).Try(HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina, 0) <> idGrupoOpcaoDisciplinar Then Continue For
 
             Dim nModulo As Integer = 0
