@@ -38,18 +38,18 @@ Public Class SituacaoModuloService
                     nModulo = periodo
                 Case 6
                     Select Case idAno
-                        Case 14
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                             nModulo = periodo
-                        Case 15, 16
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_11, Nivel_IdadeEnum.Nivel_ID_Mais_12
                             nModulo = periodo + 3
                     End Select
                 Case 9
                     Select Case idAno
-                        Case 14
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                             nModulo = periodo
-                        Case 15
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                             nModulo = periodo + 3
-                        Case 16
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                             nModulo = periodo + 6
                     End Select
             End Select

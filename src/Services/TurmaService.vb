@@ -68,21 +68,21 @@ Public Class TurmaService
         Dim primeiro As Integer = 0
         Select Case nDistribuicoes
             Case 1
-                If idAno = 14 Or idAno = 15 Or idAno = 16 Then primeiro = 1
+                If idAno = Nivel_IdadeEnum.Nivel_ID_Mais_10 Or idAno = Nivel_IdadeEnum.Nivel_ID_Mais_11 Or idAno = Nivel_IdadeEnum.Nivel_ID_Mais_12 Then primeiro = 1
             Case 2
                 Select Case idAno
-                    Case 14
+                    Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                         primeiro = 1
-                    Case 15, 16
+                    Case Nivel_IdadeEnum.Nivel_ID_Mais_11, Nivel_IdadeEnum.Nivel_ID_Mais_12
                         primeiro = 4
                 End Select
             Case 3
                 Select Case idAno
-                    Case 14
+                    Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                         primeiro = 1
-                    Case 15
+                    Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                         primeiro = 4
-                    Case 16
+                    Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                         primeiro = 7
                 End Select
         End Select
