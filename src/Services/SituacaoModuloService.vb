@@ -29,8 +29,7 @@ Public Class SituacaoModuloService
             .OrderAsc(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas).ExecuteDataSet.Tables(0)
 
         For Each idHabDisciplina In dtModulos.Distinct(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas)
-            Dim idHabD As Integer = idHabDisciplina
-            Dim modulos As List(Of DataRow) = dtModulos.Rows.Cast(Of DataRow).Where(Function(r) r.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas, 0) = idHabD).ToList
+            Dim modulos As List(Of DataRow) = dtModulos.Rows.Cast(Of DataRow).Where(Function(r) r.Try(HabilitacoesRecorrenteDisciplinasModulo.Columns.Fk_HabilitacoesRecorrenteDisciplinas, 0) = idHabDisciplina).ToList
             If modulos(0).Try(HabilitacoesRecorrenteDisciplina.Columns.Fk_GrupoOpcaoDisciplina, 0) <> idGrupoOpcaoDisciplinar Then Continue For
 
             Dim nModulo As Integer = 0
@@ -39,18 +38,18 @@ Public Class SituacaoModuloService
                     nModulo = periodo
                 Case 6
                     Select Case idAno
-                        Case 14
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                             nModulo = periodo
-                        Case 15, 16
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_11, Nivel_IdadeEnum.Nivel_ID_Mais_12
                             nModulo = periodo + 3
                     End Select
                 Case 9
                     Select Case idAno
-                        Case 14
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_10
                             nModulo = periodo
-                        Case 15
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_11
                             nModulo = periodo + 3
-                        Case 16
+                        Case Nivel_IdadeEnum.Nivel_ID_Mais_12
                             nModulo = periodo + 6
                     End Select
             End Select
