@@ -214,7 +214,7 @@ Namespace Services
                     ' With 6 modules, year 14 maps periods 1, 2 and 3 to modules 1, 2 and 3. Years
                     ' 15 and 16 both map them to modules 4, 5 and 6. With 9 modules, year 16 maps
                     ' them to 7, 8 and 9 instead.
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 1)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo1)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -233,7 +233,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 1
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 2)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo2)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -252,7 +252,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 2
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 14) And (periodo = 3)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo3)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -272,7 +272,7 @@ Namespace Services
                         End Select
                         modulo = 3
 
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 1)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -291,7 +291,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 4
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 2)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -310,7 +310,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 5
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 15) And (periodo = 3)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -330,7 +330,7 @@ Namespace Services
                         End Select
                         modulo = 6
 
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 1)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -349,7 +349,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 4
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 2)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -368,7 +368,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 5
-                    Case (ldmh.Count = 6) And (t.Fk_Ano = 16) And (periodo = 3)
+                    Case (ldmh.Count = 6) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -390,7 +390,7 @@ Namespace Services
 
                     ' With 9 modules, year 14 gives modules 1 to 3, year 15 gives 4 to 6 and year
                     ' 16 gives 7 to 9. For example, year 15 and period 2 give modulo 5.
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 1)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo1)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -409,7 +409,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 1
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 2)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo2)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -428,7 +428,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 2
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 14) And (periodo = 3)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo3)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -448,7 +448,7 @@ Namespace Services
                         End Select
                         modulo = 3
 
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 1)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo4)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -467,7 +467,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 4
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 2)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo5)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -486,7 +486,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 5
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 15) And (periodo = 3)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo6)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -506,7 +506,7 @@ Namespace Services
                         End Select
                         modulo = 6
 
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 1)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 1)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo7)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -525,7 +525,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 7
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 2)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 2)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo8)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then
@@ -544,7 +544,7 @@ Namespace Services
                                 sit = sitMod
                         End Select
                         modulo = 8
-                    Case (ldmh.Count = 9) And (t.Fk_Ano = 16) And (periodo = 3)
+                    Case (ldmh.Count = 9) And (t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12) And (periodo = 3)
                         Dim linhaMatMod As LinhaMatriculaModulo = lLms.Find(AddressOf c.EncontraLinhaModulo9)
                         nota = If(linhaMatMod Is Nothing, "0", CStr(linhaMatMod.Nota))
                         If nota = "0" Then

@@ -160,9 +160,9 @@ Partial Public Class ImpressoesServicesNew
             ' Any year other than 14, 15 or 16 leaves the label without a prefix. For example,
             ' Fk_Ano 15 with class "A" gives "11º A".
             Select Case fkAno
-                Case 14 : anoTurma = "10º "
-                Case 15 : anoTurma = "11º "
-                Case 16 : anoTurma = "12º "
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_10 : anoTurma = "10º "
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_11 : anoTurma = "11º "
+                Case Nivel_IdadeEnum.Nivel_ID_Mais_12 : anoTurma = "12º "
             End Select
 
             tabela.Rows.Add(nomeDisciplina, anoTurma & designacaoTurma)

@@ -259,7 +259,7 @@ Namespace Services
                         modulo = periodo
 
                     ' Six modules in year 14 cover periods 1 to 3 as modules 1 to 3.
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 14 And periodo = 1
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 1
 
                         '************
 
@@ -300,7 +300,7 @@ Namespace Services
 
                         modulo = 1
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 14 And periodo = 2
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 2
 
                         '************
 
@@ -341,7 +341,7 @@ Namespace Services
 
                         modulo = 2
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 14 And periodo = 3
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 3
 
 
                         '************
@@ -384,7 +384,7 @@ Namespace Services
                         modulo = 3
 
                     ' Six modules in year 15 cover periods 1 to 3 as modules 4 to 6.
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 15 And periodo = 1
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 1
 
                         '************
 
@@ -425,7 +425,7 @@ Namespace Services
 
                         modulo = 4
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 15 And periodo = 2
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 2
 
                         '************
 
@@ -466,7 +466,7 @@ Namespace Services
 
                         modulo = 5
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 15 And periodo = 3
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 3
 
                         '************
 
@@ -508,7 +508,7 @@ Namespace Services
                         modulo = 6
 
                     ' Six modules in year 16 are also numbered 4 to 6, the same as year 15.
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 16 And periodo = 1
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 1
 
                         '************
 
@@ -549,7 +549,7 @@ Namespace Services
 
                         modulo = 4
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 16 And periodo = 2
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 2
 
                         '************
 
@@ -590,7 +590,7 @@ Namespace Services
 
                         modulo = 5
 
-                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = 16 And periodo = 3
+                    Case listRecDiscMod.Count = 6 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 3
 
                         '************
 
@@ -633,7 +633,7 @@ Namespace Services
 
                     ' Nine modules are spread three per year: year 14 gives 1..3, 15 gives 4..6
                     ' and 16 gives 7..9.
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 14 And periodo = 1
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 1
 
                         '************
 
@@ -674,7 +674,7 @@ Namespace Services
 
                         modulo = 1
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 14 And periodo = 2
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 2
 
                         '************
 
@@ -715,7 +715,7 @@ Namespace Services
 
                         modulo = 2
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 14 And periodo = 3
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_10 And periodo = 3
 
                         '************
 
@@ -756,7 +756,7 @@ Namespace Services
 
                         modulo = 3
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 15 And periodo = 1
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 1
 
                         '************
 
@@ -797,7 +797,7 @@ Namespace Services
 
                         modulo = 4
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 15 And periodo = 2
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 2
 
                         '************
 
@@ -838,7 +838,7 @@ Namespace Services
 
                         modulo = 5
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 15 And periodo = 3
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_11 And periodo = 3
 
                         '************
 
@@ -880,7 +880,7 @@ Namespace Services
                         modulo = 6
                         '********************************
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 16 And periodo = 1
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 1
 
                         '************
 
@@ -922,7 +922,7 @@ Namespace Services
                         ' This is the first module of year 16 in a nine-module subject.
                         modulo = 7
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 16 And periodo = 2
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 2
 
                         '************
 
@@ -963,7 +963,7 @@ Namespace Services
 
                         modulo = 8
 
-                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = 16 And periodo = 3
+                    Case listRecDiscMod.Count = 9 And t.Fk_Ano = Nivel_IdadeEnum.Nivel_ID_Mais_12 And periodo = 3
 
                         '************
 
