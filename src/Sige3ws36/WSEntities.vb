@@ -1,5 +1,6 @@
 ' Entity types of the Sige3ws36 web-service proxy that Reference.vb uses but does not hold.
-' Every element member carries an Order because WSHorario orders its own (see gaps.md 6.2).
+' Every element member carries an Order because WSHorario orders its own, and XmlSerializer takes Order on all
+' members of a type hierarchy or on none.
 Option Strict On
 Option Explicit On
 
